@@ -1,5 +1,18 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmCompensi
     Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 
     'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
     'Può essere modificata in Progettazione Windows Form.  
@@ -870,6 +883,60 @@ Partial Class frmCompensi
         Me.PerformLayout()
 
     End Sub
-
+    Friend WithEvents lblGiornalista As System.Windows.Forms.Label
+    Friend WithEvents lblNomeGiornalista As System.Windows.Forms.Label
+    Friend WithEvents grpMensilità As System.Windows.Forms.GroupBox
+    Friend WithEvents lstMesi As System.Windows.Forms.ListBox
+    Friend WithEvents cmmdAllOut As System.Windows.Forms.Button
+    Friend WithEvents cmdOut As System.Windows.Forms.Button
+    Friend WithEvents cmdAllIn As System.Windows.Forms.Button
+    Friend WithEvents cmdIn As System.Windows.Forms.Button
+    Friend WithEvents lblPeriodiLavorati As System.Windows.Forms.Label
+    Friend WithEvents cbbAnno As System.Windows.Forms.ComboBox
+    Friend WithEvents lblAltriRegimi As System.Windows.Forms.Label
+    Friend WithEvents lblQualifica As System.Windows.Forms.Label
+    Friend WithEvents lblRetribuzione As System.Windows.Forms.Label
+    Friend WithEvents lblCompenso As System.Windows.Forms.Label
+    Friend WithEvents lblPeriodo As System.Windows.Forms.Label
+    Friend WithEvents lblRiga As System.Windows.Forms.Label
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents grpInfortuni As System.Windows.Forms.GroupBox
+    Friend WithEvents lblTotaleInfortuni As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents cmmdAllOut_inf As System.Windows.Forms.Button
+    Friend WithEvents lstOrdinamento_Inf As System.Windows.Forms.ListBox
+    Friend WithEvents cmdOut_inf As System.Windows.Forms.Button
+    Friend WithEvents cmdAllIn_inf As System.Windows.Forms.Button
+    Friend WithEvents cmdIn_inf As System.Windows.Forms.Button
+    Friend WithEvents lblMesiInfortuni As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lstMesi_inf As System.Windows.Forms.ListBox
+    Friend WithEvents cbbAnno_inf As System.Windows.Forms.ComboBox
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents grpEventi As System.Windows.Forms.GroupBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents cbbTipoImpiego As System.Windows.Forms.ComboBox
+    Friend WithEvents dtpFineAnticipata As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cbbCausaFine As System.Windows.Forms.ComboBox
+    Friend WithEvents dtpInizioEvento As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lstEventi As System.Windows.Forms.ListView
+    Friend WithEvents cmdNuovoEvento As System.Windows.Forms.Button
+    Friend WithEvents cmdSalvaEvento As System.Windows.Forms.Button
+    Friend WithEvents cmdAnnullaEvento As System.Windows.Forms.Button
+    Friend WithEvents cmdEliminaEvento As System.Windows.Forms.Button
+    Friend WithEvents dtpFineEvento As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lstOrdinamento As System.Windows.Forms.ListBox
+    Friend WithEvents cmdAnnulla As System.Windows.Forms.Button
+    Friend WithEvents cmdNuova As System.Windows.Forms.Button
+    Friend WithEvents cmdDipPrec As System.Windows.Forms.Button
+    Friend WithEvents cmdDipSucc As System.Windows.Forms.Button
+    Friend WithEvents cmdUscita As System.Windows.Forms.Button
+    Friend WithEvents cmdElimina As System.Windows.Forms.Button
+    Friend WithEvents cmdSalva As System.Windows.Forms.Button
 
 End Class

@@ -32,7 +32,7 @@ Partial Public Class frmStampe
             sTestoHtml.Append("<html><title>DASM - Denuncia Aziendale Dipendenti</title><table style='width: 100%; text-align: center' cellpadding='2'>")
 
             'Intestazione.
-            sTestoHtml.Append(GetIntestazioneStampeGARLERIA())
+            sTestoHtml.Append(GetIntestazioneStampeINPGI())
 
             'Aggiungo la prima parte.
             sTestoHtml.Append("<tr><td><br /></td></tr>")

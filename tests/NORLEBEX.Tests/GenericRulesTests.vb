@@ -1,0 +1,32 @@
+Public Class GenericRulesTests
+
+    <Fact>
+    Public Sub ControllaPIVA_AcceptsValidCheckDigitAndRejectsOthers()
+        Assert.True(Generic.ControllaPIVA("12345678903"))
+        Assert.False(Generic.ControllaPIVA("12345678901"))
+        Assert.False(Generic.ControllaPIVA("1234567"))
+    End Sub
+
+    <Fact>
+    Public Sub DecodificaCodiceAzienda_MapsLetterPrefix()
+        Assert.Equal(152, Generic.DecodificaCodiceAzienda("0152"))
+        Assert.Equal(11123, Generic.DecodificaCodiceAzienda("B123"))
+        Assert.Equal(0, Generic.DecodificaCodiceAzienda("I123"))
+    End Sub
+
+    <Fact>
+    Public Sub IsArretrato_ComparesWithTheOpenPeriod()
+        Main.rifUltimoAnno = 2024 : Main.rifUltimoMese = 6
+        Assert.True(Generic.isArretrato("5", "2024"))
+        Assert.False(Generic.isArretrato("6", "2024"))
+        Assert.True(Generic.isArretrato("13", "2023"))
+        Assert.False(Generic.isArretrato("13", "2024"))
+    End Sub
+
+    <Fact>
+    Public Sub GetAnniEta_DropsTheYearBeforeTheBirthday()
+        Assert.Equal(9, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 10)))
+        Assert.Equal(10, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 15)))
+    End Sub
+
+End Class
