@@ -32,7 +32,7 @@ Public Class Generic
     Public Shared Function GetPercorsoStampePDF() As String
         Dim XDoc As New XmlDocument
         Try
-            XDoc.Load(GetApplicationPath() & "IniDASM.xml")
+            XDoc.Load(GetApplicationPath() & "IniDasm.xml")
             ' The XML is loaded only to confirm it is readable. The result is always the Stampe
             ' folder, with no trailing backslash, or "" when loading fails.
             GetPercorsoStampePDF = GetApplicationPath() & "Stampe"
@@ -307,7 +307,7 @@ Public Class Generic
         Try
             GetApplicationPath = Assembly.GetExecutingAssembly.Location.ToString
             ' The result always ends with a backslash, and callers append file names directly.
-            GetApplicationPath = GetApplicationPath.Substring(0, GetApplicationPath.LastIndexOf("\")) & "\"
+            GetApplicationPath = GetApplicationPath.Substring(0, GetApplicationPath.LastIndexOf(IO.Path.DirectorySeparatorChar)) & "\"
         Catch ex As Exception
             Throw ex
         End Try
@@ -354,8 +354,8 @@ Public Class Generic
                 MessageBox.Show("Cartella '\Template' non trovata", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
-            If Not System.IO.File.Exists(GetApplicationPath() & "\Template\dbNorleBexBase.mdb") Then
-                MessageBox.Show("File 'dbNorleBexBase.mdb' non trovato", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If Not System.IO.File.Exists(GetApplicationPath() & "\Template\dbNORLEBEXBase.mdb") Then
+                MessageBox.Show("File 'dbNORLEBEXBase.mdb' non trovato", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
 

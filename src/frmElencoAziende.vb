@@ -81,7 +81,7 @@ Public Class frmElencoAziende
                 ' The company file name is the database folder plus "dbDasm", the code, the
                 ' tipoRAI and ".mdb". Code "A123" with type "X" gives "dbDasmA123X.mdb", the same
                 ' 15-character shape that cmdAggiungi_Click checks.
-                If IO.File.Exists(GetLocazioneDB() + "dbDasm" & rsAziende.Rows(intRow)("CodAzienda") & rifTipoRAI & ".mdb") Then
+                If IO.File.Exists(GetLocazioneDB() + "dbDASM" & rsAziende.Rows(intRow)("CodAzienda") & rifTipoRAI & ".mdb") Then
 
                     Try
                         rsTemp = New DataTable
