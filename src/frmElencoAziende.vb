@@ -78,8 +78,8 @@ Public Class frmElencoAziende
                 ' This assigns the shared rifTipoRAI and not a local, so after the loop it holds
                 ' the last company's type.
                 rifTipoRAI = rsAziende.Rows(intRow)("tipoRAI")
-                ' The company file name is the database folder plus "dbDasm", the code, the
-                ' tipoRAI and ".mdb". Code "A123" with type "X" gives "dbDasmA123X.mdb", the same
+                ' The company file name is the database folder plus "dbDASM", the code, the
+                ' tipoRAI and ".mdb". Code "A123" with type "X" gives "dbDASMA123X.mdb", the same
                 ' 15-character shape that cmdAggiungi_Click checks.
                 If IO.File.Exists(GetLocazioneDB() + "dbDASM" & rsAziende.Rows(intRow)("CodAzienda") & rifTipoRAI & ".mdb") Then
 
