@@ -24,6 +24,18 @@ Public Class GenericRulesTests
     End Sub
 
     <Fact>
+    Public Sub OkPeriodo_RefusesBadMonthsAndPeriodsOutOfRange()
+        Main.rifUltimoAnno = 2024 : Main.rifUltimoMese = 6
+        Using box As New MessageBoxAnswers()
+            Assert.True(Generic.okPeriodo("6", "2024"))
+            Assert.False(Generic.okPeriodo("15", "2024"))
+            Assert.False(Generic.okPeriodo("7", "2024"))
+            Assert.False(Generic.okPeriodo("5", "2019"))
+            Assert.Equal({"Mese non valido !", "Periodo successivo alla denuncia !", "Periodo oltre 5 anni: non ammesso !"}, box.Texts)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GetAnniEta_DropsTheYearBeforeTheBirthday()
         Assert.Equal(9, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 10)))
         Assert.Equal(10, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 15)))
