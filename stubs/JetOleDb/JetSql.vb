@@ -35,7 +35,7 @@ Namespace Global.System.Data.OleDb
         Private ReadOnly FunzioniTesto As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
             "TRIM", "LTRIM", "RTRIM", "JETLEFT", "JETRIGHT", "SUBSTR", "JETCSTR", "UPPER", "LOWER", "JETCAT", "REPLACE", "FORMAT"}
 
-        Function Traduci(ByVal sSql As String, ByVal conn As OleDbConnection) As String
+        Function Traduci(ByVal sSql As String, ByVal conn As OleDbConnection, Optional ByVal lAlias As HashSet(Of String) = Nothing) As String
             Dim lista As List(Of Tok) = Raggruppa(Tokenizza(sSql), 0)
             While lista.Count > 0 AndAlso lista(lista.Count - 1).Kind = "O"c AndAlso lista(lista.Count - 1).Text = ";"
                 lista.RemoveAt(lista.Count - 1)
@@ -46,7 +46,14 @@ Namespace Global.System.Data.OleDb
                 lista = TraduciDDL(lista)
             Else
                 If lista(0).Es("DELETE") Then lista = TraduciDelete(lista)
-                Livello(lista, conn, True)
+                Livello(lista, conn)
+                ' The names given with AS in the outer select list (see OleDbDataAdapter.NomiJet).
+                If lAlias IsNot Nothing Then
+                    Dim iFrom As Integer = lista.FindIndex(Function(t) t.Es("FROM"))
+                    For k As Integer = 0 To If(iFrom < 0, lista.Count, iFrom) - 2
+                        If lista(k).Es("AS") Then lAlias.Add(Nome(lista(k + 1).Text))
+                    Next
+                End If
             End If
             Return Scrivi(lista)
         End Function
@@ -168,7 +175,7 @@ Namespace Global.System.Data.OleDb
         ''' <summary>
         ''' Translates one nesting level (and, recursively, the groups in it).
         ''' </summary>
-        Sub Livello(ByVal l As List(Of Tok), ByVal conn As OleDbConnection, ByVal bTesta As Boolean)
+        Sub Livello(ByVal l As List(Of Tok), ByVal conn As OleDbConnection)
             Dim i As Integer = 0
             While i < l.Count
                 Dim t As Tok = l(i)
@@ -190,7 +197,7 @@ Namespace Global.System.Data.OleDb
                     t.Text = If(t.Es("TRUE"), "-1", "0")
                     t.Kind = "N"c
                 ElseIf t.Es("DISTINCTROW") Then
-                    l.RemoveAt(i)
+                    Distinctrow(l, i)
                     Continue While
                 ElseIf t.Es("TOP") AndAlso i > 0 AndAlso (l(i - 1).Es("SELECT") OrElse l(i - 1).Es("DISTINCT")) AndAlso i + 1 < l.Count AndAlso l(i + 1).Kind = "N"c Then
                     ' SELECT TOP n ... -> SELECT ... LIMIT n, at the end of this level.
@@ -200,7 +207,7 @@ Namespace Global.System.Data.OleDb
                     l.Add(New Tok("N"c, sN))
                     Continue While
                 End If
-                If t.Kind = "G"c Then Livello(t.Items, conn, False)
+                If t.Kind = "G"c Then Livello(t.Items, conn)
                 i += 1
             End While
             Operatori(l, conn)
@@ -214,6 +221,58 @@ Namespace Global.System.Data.OleDb
                 End If
                 i += 1
             End While
+        End Sub
+
+        ''' <summary>
+        ''' SELECT DISTINCTROW drops the repeats that come only from joined tables none of whose
+        ''' columns are output: GROUP BY the rowids of the output tables. With columns of every
+        ''' table output it changes nothing and is dropped.
+        ''' </summary>
+        Private Sub Distinctrow(ByVal l As List(Of Tok), ByVal i As Integer)
+            l.RemoveAt(i)
+            Dim iFrom As Integer = l.FindIndex(i, Function(t) t.Es("FROM"))
+            If iFrom < 0 Then Return
+            Dim iFine As Integer = l.FindIndex(iFrom, Function(t) t.Es("WHERE") OrElse t.Es("GROUP") OrElse t.Es("ORDER") OrElse t.Es("HAVING") OrElse t.Es("UNION") OrElse t.Es("LIMIT"))
+            If iFine < 0 Then iFine = l.Count
+            If l.Skip(iFine).Any(Function(t) t.Es("GROUP")) Then Return
+            Dim lTabelle As New List(Of String)
+            TabelleFrom(l.GetRange(iFrom, iFine - iFrom), lTabelle)
+            Dim uscita As New List(Of String)
+            For k As Integer = i To iFrom - 1
+                If l(k).Kind = "O"c AndAlso l(k).Text = "*" AndAlso Not (k > 0 AndAlso l(k - 1).Text = ".") Then Return
+                If l(k).Kind = "I"c AndAlso k + 1 < iFrom AndAlso l(k + 1).Text = "." Then
+                    Dim sNome As String = Nome(l(k).Text)
+                    If Not uscita.Contains(sNome) Then uscita.Add(sNome)
+                End If
+            Next
+            If uscita.Count = 0 OrElse lTabelle.All(Function(t) uscita.Contains(t)) OrElse Not uscita.All(Function(t) lTabelle.Contains(t)) Then Return
+            Dim iGruppo As Integer = l.FindIndex(iFrom, Function(t) t.Es("ORDER") OrElse t.Es("HAVING") OrElse t.Es("UNION") OrElse t.Es("LIMIT"))
+            If iGruppo < 0 Then iGruppo = l.Count
+            Dim g As New List(Of Tok) From {New Tok("I"c, "GROUP"), New Tok("I"c, "BY")}
+            For Each sTab As String In uscita
+                If g.Count > 2 Then g.Add(New Tok("O"c, ","))
+                g.AddRange({New Tok("I"c, sTab), New Tok("O"c, "."), New Tok("I"c, "rowid")})
+            Next
+            l.InsertRange(iGruppo, g)
+        End Sub
+
+        ''' <summary>
+        ''' The tables (or their aliases) of a FROM clause, lower case.
+        ''' </summary>
+        Private Sub TabelleFrom(ByVal l As List(Of Tok), ByVal r As List(Of String))
+            For k As Integer = 0 To l.Count - 1
+                If l(k).Kind = "G"c Then
+                    TabelleFrom(l(k).Items, r)
+                ElseIf l(k).Kind = "I"c AndAlso Not Confini.Contains(l(k).Text) AndAlso (k = 0 OrElse l(k - 1).Es("FROM") OrElse l(k - 1).Es("JOIN") OrElse l(k - 1).Text = ",") Then
+                    Dim sNome As String = Nome(l(k).Text)
+                    If k + 1 < l.Count AndAlso l(k + 1).Es("AS") AndAlso k + 2 < l.Count Then
+                        sNome = Nome(l(k + 2).Text)
+                    ElseIf k + 1 < l.Count AndAlso l(k + 1).Kind = "I"c AndAlso Not Confini.Contains(l(k + 1).Text) Then
+                        sNome = Nome(l(k + 1).Text)
+                    End If
+                    r.Add(sNome)
+                End If
+            Next
         End Sub
 
         ''' <summary>

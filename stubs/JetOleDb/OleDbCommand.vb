@@ -13,6 +13,8 @@ Namespace Global.System.Data.OleDb
         Public Property Transaction As OleDbTransaction
         ' Columns of the source row whose values fill the "?" markers (set by OleDbCommandBuilder).
         Friend SourceColumns As List(Of String)
+        ' Names given with AS in the select list of the last translated statement.
+        Friend lAlias As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New()
         End Sub
@@ -38,7 +40,8 @@ Namespace Global.System.Data.OleDb
         Friend Function CreaComando(Optional ByVal row As DataRow = Nothing) As SqliteCommand
             If Connection Is Nothing Then Throw New InvalidOperationException("Proprietà Connection non inizializzata.")
             If Connection.State <> ConnectionState.Open Then Throw New InvalidOperationException("La connessione non è aperta.")
-            Dim cmd As New SqliteCommand(JetSql.Traduci(CommandText, Connection), Connection.Sqlite)
+            lAlias.Clear()
+            Dim cmd As New SqliteCommand(JetSql.Traduci(CommandText, Connection, lAlias), Connection.Sqlite)
             If Transaction IsNot Nothing Then cmd.Transaction = Transaction.Sqlite
             cmd.CommandTimeout = CommandTimeout
             If SourceColumns IsNot Nothing AndAlso row IsNot Nothing Then

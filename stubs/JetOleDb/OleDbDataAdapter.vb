@@ -42,7 +42,7 @@ Namespace Global.System.Data.OleDb
                             sNomi(i) = r.GetName(i)
                             sTipi(i) = r.GetDataTypeName(i)
                         Next
-                        NomiJet(r, sNomi)
+                        NomiJet(r, sNomi, SelectCommand.lAlias)
                         While r.Read()
                             Dim v(n - 1) As Object
                             For i As Integer = 0 To n - 1
@@ -90,15 +90,22 @@ Namespace Global.System.Data.OleDb
         End Function
 
         ''' <summary>
-        ''' Jet names a column that two tables of the SELECT share "TABLE.column"; other repeated
-        ''' names get a number, as the ADO.NET adapters do.
+        ''' Jet names a column that two tables of the SELECT share "TABLE.column", except the one
+        ''' given that name with AS (taken as the last of them); other repeated names get a number,
+        ''' as the ADO.NET adapters do.
         ''' </summary>
-        Private Shared Sub NomiJet(ByVal r As SqliteDataReader, ByVal sNomi() As String)
+        Private Shared Sub NomiJet(ByVal r As SqliteDataReader, ByVal sNomi() As String, ByVal lAlias As HashSet(Of String))
             Dim dup As New List(Of Integer)
             For i As Integer = 0 To sNomi.Length - 1
+                Dim bUltimo As Boolean = True
+                Dim bDoppio As Boolean = False
                 For j As Integer = 0 To sNomi.Length - 1
-                    If i <> j AndAlso String.Equals(sNomi(i), sNomi(j), StringComparison.OrdinalIgnoreCase) Then dup.Add(i) : Exit For
+                    If i <> j AndAlso String.Equals(sNomi(i), sNomi(j), StringComparison.OrdinalIgnoreCase) Then
+                        bDoppio = True
+                        If j > i Then bUltimo = False
+                    End If
                 Next
+                If bDoppio AndAlso Not (bUltimo AndAlso lAlias.Contains(sNomi(i))) Then dup.Add(i)
             Next
             If dup.Count = 0 Then Return
             Dim schema As DataTable = r.GetSchemaTable()
