@@ -289,7 +289,7 @@ Namespace Global.System.Data.OleDb
                         If bFine OrElse (l(j).Kind = "O"c AndAlso l(j).Text = ",") Then
                             Dim k As Integer = j
                             If k - 1 >= inizio AndAlso (l(k - 1).Es("ASC") OrElse l(k - 1).Es("DESC")) Then k -= 1
-                            If k > inizio AndAlso Not (k - inizio = 1 AndAlso l(inizio).Kind = "N"c) AndAlso Not l(k - 1).Es("NOCASE") Then
+                            If k > inizio AndAlso Not (k - inizio = 1 AndAlso l(inizio).Kind = "N"c) AndAlso Not l(k - 1).Es("NOCASE") AndAlso Not l(k - 1).Es("rowid") Then
                                 l.Insert(k, New Tok("I"c, "COLLATE"))
                                 l.Insert(k + 1, New Tok("I"c, "NOCASE"))
                                 j += 2

@@ -107,13 +107,14 @@ Namespace Global.System.Data.OleDb
                 Next
                 If bDoppio AndAlso Not (bUltimo AndAlso lAlias.Contains(sNomi(i))) Then dup.Add(i)
             Next
-            If dup.Count = 0 Then Return
-            Dim schema As DataTable = r.GetSchemaTable()
-            For Each i As Integer In dup
-                Dim sTab As String = schema.Rows(i)("BaseTableName") & ""
-                Dim sCol As String = schema.Rows(i)("BaseColumnName") & ""
-                If sTab <> "" AndAlso sCol <> "" Then sNomi(i) = sTab & "." & sCol
-            Next
+            If dup.Count > 0 Then
+                Dim schema As DataTable = r.GetSchemaTable()
+                For Each i As Integer In dup
+                    Dim sTab As String = schema.Rows(i)("BaseTableName") & ""
+                    Dim sCol As String = schema.Rows(i)("BaseColumnName") & ""
+                    If sTab <> "" AndAlso sCol <> "" Then sNomi(i) = sTab & "." & sCol
+                Next
+            End If
             Dim visti As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For i As Integer = 0 To sNomi.Length - 1
                 Dim sNome As String = sNomi(i)
