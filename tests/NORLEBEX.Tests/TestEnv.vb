@@ -1,0 +1,98 @@
+Imports System.IO
+
+''' <summary>
+''' A fresh data environment beside NORLEBEX.exe in the test output folder (Generic.GetApplicationPath):
+''' IniDasm.xml, DB\ with an empty registry, Template\dbNORLEBEXBase.mdb, and companies made as the
+''' program's "Nuova" makes them.
+''' </summary>
+Public Module TestEnv
+
+    Public Const NomeRegistro As String = "dbRegistro.mdb"
+
+    ' The template and the empty registry as the build laid them, read once per test run, so that a
+    ' test that changes the template leaves the next one a fresh copy.
+    Private templateBase As Byte()
+    Private registroVuoto As Byte()
+
+    ''' <summary>The folder of NORLEBEX.exe, as a native path.</summary>
+    Public ReadOnly Property AppDir As String
+        Get
+            Return Path.GetDirectoryName(GetType(Generic).Assembly.Location)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Lays IniDasm.xml (five nodes, LocazioneDB empty), DB\ holding only a fresh registry, a fresh
+    ''' Template\dbNORLEBEXBase.mdb, and clears the rif* globals of Main.
+    ''' </summary>
+    Public Sub Reset()
+        Dim sTemplate As String = Path.Combine(AppDir, "Template", "dbNORLEBEXBase.mdb")
+        If templateBase Is Nothing Then
+            templateBase = File.ReadAllBytes(sTemplate)
+            registroVuoto = File.ReadAllBytes(Path.Combine(AppDir, "Template", NomeRegistro))
+        End If
+        File.WriteAllBytes(sTemplate, templateBase)
+
+        File.WriteAllText(Path.Combine(AppDir, "IniDasm.xml"),
+            "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
+            "<Dasm>" & vbLf &
+            "  <LocazioneDB></LocazioneDB>" & vbLf &
+            "  <NomeDbRegistro>" & NomeRegistro & "</NomeDbRegistro>" & vbLf &
+            "  <PercorsoExport></PercorsoExport>" & vbLf &
+            "  <PercorsoImport></PercorsoImport>" & vbLf &
+            "  <PercorsoOldDasm></PercorsoOldDasm>" & vbLf &
+            "</Dasm>" & vbLf)
+
+        Dim sDB As String = Path.Combine(AppDir, "DB")
+        If Directory.Exists(sDB) Then Directory.Delete(sDB, True)
+        Directory.CreateDirectory(sDB)
+        File.WriteAllBytes(Path.Combine(sDB, NomeRegistro), registroVuoto)
+
+        Main.rifCodAzienda = ""
+        Main.rifRagSocAzienda = ""
+        Main.rifUltimoMese = ""
+        Main.rifUltimoAnno = ""
+        Main.rifIDPeriodo = 0
+        Main.rifTipoRAI = ""
+        Main.rifFileExport = ""
+        Main.rifFileStampaPDF = ""
+        Main.rifTitoloStampa = ""
+        Main.rifDecontribuzioneSud = False
+        Main.rifStampaL17820 = False
+        Main.rifGiornalistaL17820 = ""
+    End Sub
+
+    ''' <summary>
+    ''' Creates company <paramref name="code"/> as frmDatiAzienda's "Nuova" does (copy of the template to
+    ''' DB\dbDASM&lt;code&gt;C.mdb, its AZIENDA data, the first STORICO_AZ period, the AZIENDE row with
+    ''' tipoRAI "C") and opens it (rifCodAzienda, rifTipoRAI, rifRagSocAzienda, rifIDPeriodo,
+    ''' rifUltimoMese, rifUltimoAnno). Returns the path of the company file.
+    ''' </summary>
+    Public Function NewCompany(code As String, anno As Integer, mese As Integer) As String
+        Dim sFile As String = Path.Combine(AppDir, "DB", "dbDASM" & code & "C.mdb")
+        Dim sRagSoc As String = "Azienda " & code
+        File.Copy(Path.Combine(AppDir, "Template", "dbNORLEBEXBase.mdb"), sFile)
+        Main.rifTipoRAI = "C"
+
+        Dim sSQL(1) As String
+        sSQL(0) = "UPDATE AZIENDA SET Cod_azienda='" & Generic.Apice(code) & "', Cod_Fiscale='12345678903', P_IVA='12345678903'"
+        sSQL(0) &= ", Ragione_Sociale1='" & Generic.Apice(sRagSoc) & "', Ragione_Sociale2='', Indirizzo='Via Roma 1', Cap='00100'"
+        sSQL(0) &= ", Localita='Roma', Provincia='RM', Indirizzo_PEC='', flNO_PIVA ='0'"
+        sSQL(1) = "INSERT INTO STORICO_AZ (Anno_Rif, Mese_Rif, flGP, flGS, Cod_Contribuzione, Cod_Contratto) "
+        sSQL(1) &= " VALUES (" & anno & "," & mese & ", 0, -1, 99, 1)"
+        ManageDB.Query_Execute_Trans(sSQL, code)
+
+        ManageDB.Query_Execute("INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno, tipoRAI) VALUES ('" &
+                               Generic.Apice(code) & "','" & Generic.Apice(sRagSoc) & "','" & mese.ToString("00") & "','" & anno & "','C')", "", True)
+
+        Dim dt As New System.Data.DataTable
+        ManageDB.Query_Select("SELECT max(ID_Periodo) as idPeriodo FROM STORICO_AZ", code, dt)
+        Main.rifCodAzienda = code
+        Main.rifRagSocAzienda = sRagSoc
+        Main.rifIDPeriodo = CLng(dt.Rows(0)("idPeriodo"))
+        Main.rifUltimoMese = mese.ToString("00")
+        Main.rifUltimoAnno = anno.ToString()
+        Return sFile
+    End Function
+
+End Module
