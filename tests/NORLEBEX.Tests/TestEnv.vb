@@ -14,10 +14,13 @@ Public Module TestEnv
     Private templateBase As Byte()
     Private registroVuoto As Byte()
 
-    ''' <summary>The folder of NORLEBEX.exe, as a native path.</summary>
+    ''' <summary>
+    ''' The folder NORLEBEX.exe runs from (Generic.GetApplicationPath, as a native path). Under a test
+    ''' runner that shadow-copies assemblies it is not the build output folder.
+    ''' </summary>
     Public ReadOnly Property AppDir As String
         Get
-            Return Path.GetDirectoryName(GetType(Generic).Assembly.Location)
+            Return Generic.GetApplicationPath().TrimEnd("\"c)
         End Get
     End Property
 
@@ -26,12 +29,15 @@ Public Module TestEnv
     ''' Template\dbNORLEBEXBase.mdb, and clears the rif* globals of Main.
     ''' </summary>
     Public Sub Reset()
-        Dim sTemplate As String = Path.Combine(AppDir, "Template", "dbNORLEBEXBase.mdb")
         If templateBase Is Nothing Then
-            templateBase = File.ReadAllBytes(sTemplate)
-            registroVuoto = File.ReadAllBytes(Path.Combine(AppDir, "Template", NomeRegistro))
+            ' The build output folder, where the build laid the template and the empty registry.
+            Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(Generic).Assembly.CodeBase).LocalPath)
+            templateBase = File.ReadAllBytes(Path.Combine(sBuild, "Template", "dbNORLEBEXBase.mdb"))
+            registroVuoto = File.ReadAllBytes(Path.Combine(sBuild, "Template", NomeRegistro))
         End If
-        File.WriteAllBytes(sTemplate, templateBase)
+        Directory.CreateDirectory(Path.Combine(AppDir, "Template"))
+        File.WriteAllBytes(Path.Combine(AppDir, "Template", "dbNORLEBEXBase.mdb"), templateBase)
+        File.WriteAllBytes(Path.Combine(AppDir, "Template", NomeRegistro), registroVuoto)
 
         File.WriteAllText(Path.Combine(AppDir, "IniDasm.xml"),
             "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
