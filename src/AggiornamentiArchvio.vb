@@ -50,10 +50,10 @@ Public Class AggiornamentiArchvio
             End If
 
             If flAggiornaTabelle = True Then
-                ' The literal 49 makes the first template statement land at index 50, after the
-                ' schema slots 0 to 48. Because a literal is passed, only the array grows here; no
+                ' The literal 51 makes the first template statement land at index 52, after the
+                ' schema slots 0 to 51. Because a literal is passed, only the array grows here; no
                 ' count comes back to this method.
-                If AggiornaTabelleBase(True, 49, sSQLTrans) = False Then
+                If AggiornaTabelleBase(True, 51, sSQLTrans) = False Then
                     ' A version mismatch ends the process here. No queued statement has run yet,
                     ' so the database is left as it was.
                     Attesa("Chiusura")
@@ -199,13 +199,13 @@ Public Class AggiornamentiArchvio
     Private Sub Update60000()
 
         Try
-            ReDim Preserve sSQLTrans(48)
+            ReDim Preserve sSQLTrans(51)
 
             ' Delete Tabelle obsolete
 
-            sSQLTrans(17) = "DROP TABLE ACCORDI_IS"
-            sSQLTrans(18) = "DROP TABLE ConguaglioContrAgg"
-            sSQLTrans(19) = "DROP TABLE CREDITI"
+            sSQLTrans(49) = "DROP TABLE ACCORDI_IS"
+            sSQLTrans(50) = "DROP TABLE ConguaglioContrAgg"
+            sSQLTrans(51) = "DROP TABLE CREDITI"
             sSQLTrans(20) = "DROP TABLE CREDITI_G"
             sSQLTrans(21) = "DROP TABLE CREDITI_M"
             sSQLTrans(22) = "DROP TABLE DEBITI"
