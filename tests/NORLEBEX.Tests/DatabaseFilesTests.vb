@@ -151,10 +151,13 @@ Public Class DatabaseFilesTests
 
         Dim trovati As New List(Of String)
         For Each r As DataRow In dt.Rows
-            trovati.Add(Trim(CStr(r("Nominativo"))) & " " & CStr(r("Tipo")) & If(CStr(r("Nota") & "") <> "", " " & CStr(r("Nota")), ""))
+            ' Name, check, note, and the pay record the anomaly list opens (ID_Retribuzione).
+            Dim sId As String = If(dt.Columns.Contains("ID_Retribuzione"), r("ID_Retribuzione").ToString(), "")
+            trovati.Add(Trim(CStr(r("Nominativo"))) & " " & CStr(r("Tipo")) & " " & CStr(r("Nota") & "") & "#" & sId)
         Next
         trovati.Sort()
-        Assert.Equal({"BIANCHI ANNA 2", "BRUNO ANNA 6", "BRUNO ANNA 7 02/2024", "ESPOSITO ANNA 9", "GIALLI ANNA 5", "NERI ANNA 4", "ROSSI ANNA 1", "VERDI ANNA 3"}, trovati.ToArray())
+        Assert.Equal({"BIANCHI ANNA 2 #2", "BRUNO ANNA 6 #6", "BRUNO ANNA 7 02/2024#6", "ESPOSITO ANNA 9 #", "GIALLI ANNA 5 #5",
+                      "NERI ANNA 4 #4", "ROSSI ANNA 1 #1", "VERDI ANNA 3 #3"}, trovati.ToArray())
         ' The contracts are rebuilt in CONTRATTI_GS, and the covering ones are stamped with the period.
         Assert.Equal(7, Leggi("SELECT * FROM CONTRATTI_GS", "A003").Rows.Count)
         Assert.Equal("D", Leggi("SELECT TipoImpiego FROM CONTRATTI_GS WHERE Id_Dipendente = 8", "A003").Rows(0)("TipoImpiego"))
