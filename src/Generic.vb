@@ -352,11 +352,11 @@ Public Class Generic
         Try
             If Not Directory.Exists(GetApplicationPath() & "\Template") Then
                 MessageBox.Show("Cartella '\Template' non trovata", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Return False
+                Return True
             End If
             If Not System.IO.File.Exists(GetApplicationPath() & "\Template\dbNORLEBEXBase.mdb") Then
                 MessageBox.Show("File 'dbNORLEBEXBase.mdb' non trovato", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Return False
+                Return True
             End If
 
         Catch ex As Exception

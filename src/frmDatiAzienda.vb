@@ -461,13 +461,14 @@ Public Class frmDatiAzienda
 
                 ' The registry row goes to the global database ("") only after the employer's
                 ' database is filled.
-                sSQL(0) = "INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno)"
+                sSQL(0) = "INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno, TipoRAI)"
                 sSQL(0) = sSQL(0) & " VALUES ("
                 sSQL(0) = sSQL(0) & "'" & Generic.Apice(txtPosINPGI.Text) & "'"
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtRagSoc1.Text) & "'"
                 ' The month is stored as two-digit text, e.g. "3" becomes "03".
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtMese.Text.PadLeft(2, CChar("0"))) & "'"
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtAnno.Text) & "'"
+                sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(Main.rifTipoRAI) & "'"
                 sSQL(0) = sSQL(0) & ")"
 
                 Call ManageDB.Query_Execute(sSQL(0), "", True)

@@ -98,12 +98,12 @@ Public Class frmElencoAziende
                         strSql = CreaStringaUpdate(rsTemp.Rows(0)("Mese_rif").ToString.PadLeft(2, "0"c), rsTemp.Rows(0)("Anno_rif"), rifTipoRAI, rsAziende.Rows(intRow)("CodAzienda"), rsTemp.Rows(0)("RagioneSociale"))
                         Query_Execute(strSql, "", True)
                     Catch ex As Exception
-                        strSql = CreaStringaUpdate("", "", "", rsAziende.Rows(intRow)("CodAzienda"), "")
+                        strSql = CreaStringaUpdate("", "", rifTipoRAI, rsAziende.Rows(intRow)("CodAzienda"), "")
                         Query_Execute(strSql, "", True)
                     End Try
 
                 Else
-                    strSql = CreaStringaUpdate("", "", "", rsAziende.Rows(intRow)("CodAzienda"), "")
+                    strSql = CreaStringaUpdate("", "", rifTipoRAI, rsAziende.Rows(intRow)("CodAzienda"), "")
                     Query_Execute(strSql, "", True)
                 End If
             Next intRow
@@ -282,6 +282,8 @@ Public Class frmElencoAziende
 
     Private Sub cmdNuovaAzienda_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNuova.Click
         ' The current company code is cleared so the data form starts with no company.
+        ' A new company is a copy of the template, so without it the list stays open.
+        If IsInvalidTemplate() Then Exit Sub
         rifCodAzienda = ""
         Me.Close()
         frmDatiAzienda.ShowForm("", 0, 0)
@@ -312,7 +314,7 @@ Public Class frmElencoAziende
         Dim Copia As Boolean = True
         Try
             ' chiede conferma se sta per sostituire un db d'origine
-            Dim fname As String = objOpenFile.FileName.Substring(objOpenFile.FileName.LastIndexOf("\") + 1)
+            Dim fname As String = objOpenFile.FileName.Substring(objOpenFile.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
             Dim Codice As String
 
             ' 15 characters are "dbdasm" (6), the code (4), the type (1) and ".mdb" (4).
@@ -367,7 +369,7 @@ Public Class frmElencoAziende
             End If
 
             If Copia Then
-                strSql = "INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno) "
+                strSql = "INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno, TipoRAI) "
                 strSql += " VALUES ("
                 strSql += "'" + Codice.Replace("'", "''") + "'"
                 strSql += ", '" + rs.Rows(0).Item("Ragione_sociale1").ToString.Replace("'", "''") + "'"
@@ -375,6 +377,7 @@ Public Class frmElencoAziende
                 ' ControllaPeriodi writes.
                 strSql += ", '" + rs.Rows(0).Item("UltimoMese").ToString.PadLeft(2, "0"c).Replace("'", "''") + "'"
                 strSql &= ", '" & rs.Rows(0).Item("UltimoAnno").ToString.Replace("'", "''") & "'"
+                strSql &= ", '" & rifTipoRAI.Replace("'", "''") & "'"
                 strSql += ")"
 
                 Query_Execute(strSql, "", True)

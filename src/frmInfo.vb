@@ -1,4 +1,21 @@
-' SKELETON: to be written by its issue.
+''' <summary>
+''' ? > Info DASM: nome del programma, versione e registro in uso.
+''' </summary>
 Public Class frmInfo
-    Inherits System.Windows.Forms.Form
+
+    Private Sub frmInfo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        MdiParent = frmMDI
+        lblProgramma.Text = My.Application.Info.ProductName & " - " & My.Application.Info.Description
+        lblVersione.Text = "Versione " & GetAppVersion()
+        Try
+            lblRegistro.Text = "Registro in uso: " & GetLocazioneDB() & GetNomeDBregistro()
+        Catch ex As Exception
+            lblRegistro.Text = "Registro in uso: nessuno"
+        End Try
+    End Sub
+
+    Private Sub cmdUscita_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUscita.Click
+        Me.Close()
+    End Sub
+
 End Class

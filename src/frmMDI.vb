@@ -377,21 +377,24 @@ Public Class frmMDI
             End If
 
             Connessione = OpenDBConnection(rifAzienda)
-            ' This gives four slots, indices 0 to 3, one for each delete statement below.
-            ReDim sDel(3)
+            ' This gives seven slots, indices 0 to 6, one for each delete statement below.
+            ReDim sDel(6)
 
             i = 0
 
             For i = 0 To dt.Rows.Count - 1
                 iPeriodo = dt.Rows(i)("Id_periodo")
-                ' The deletes run child-first. EVENTI rows are found only through their
-                ' RETRIBUZIONI rows, so RETRIBUZIONI must still exist when this statement runs.
+                ' The deletes run child-first. WCONTR, WMESIC and WMESII rows are found only
+                ' through their WCOMP rows, so WCOMP must still exist when these statements run.
                 ' STORICO_AZ goes last because its ID_Periodo is the key every other statement
                 ' filters on.
-                sDel(0) = "DELETE EVENTI.* FROM RETRIBUZIONI INNER JOIN EVENTI ON RETRIBUZIONI.id_Retribuzione = EVENTI.id_Retribuzione WHERE RETRIBUZIONI.ID_Periodo = " & iPeriodo
-                sDel(1) = "DELETE * FROM RETRIBUZIONI WHERE ID_Periodo = " & iPeriodo
-                sDel(2) = "DELETE * FROM STORICO_DIP WHERE ID_Periodo = " & iPeriodo
-                sDel(3) = "DELETE * FROM STORICO_AZ WHERE ID_Periodo = " & iPeriodo
+                sDel(0) = "DELETE * FROM WCONTR WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
+                sDel(1) = "DELETE * FROM WMESIC WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
+                sDel(2) = "DELETE * FROM WMESII WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
+                sDel(3) = "DELETE * FROM WCOMP WHERE ID_Periodo = " & iPeriodo
+                sDel(4) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo = " & iPeriodo
+                sDel(5) = "DELETE * FROM STORICO_DIP WHERE ID_Periodo = " & iPeriodo
+                sDel(6) = "DELETE * FROM STORICO_AZ WHERE ID_Periodo = " & iPeriodo
 
                 ' There is one call for each period. If a call throws, the loop stops at the
                 ' Catch, and periods already handled stay deleted.
