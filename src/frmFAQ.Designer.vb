@@ -42,6 +42,7 @@ Partial Class frmFAQ
         Me.txtRisposta.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtRisposta.Size = New System.Drawing.Size(595, 220)
         Me.txtRisposta.TabIndex = 1
+        Me.txtRisposta.TabStop = False
         '
         'cmdUscita
         '

@@ -10,7 +10,7 @@ Imports System.Xml
 Public Class frmSelezionaDB
 
     ''' <summary>
-    ''' Il registro fornito con il programma, nella sua cartella DB.
+    ''' Il registro vuoto fornito con il programma, nella sua cartella Template.
     ''' </summary>
     Private Const NOME_REGISTRO As String = "dbRegistro.mdb"
 
@@ -56,7 +56,7 @@ Public Class frmSelezionaDB
                 If File.Exists(sCartella & sNome) Then
                     If MessageBox.Show("Nella cartella è già presente un registro." & vbLf & "Si desidera utilizzarlo?", "NORLEBEX", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then Exit Sub
                 Else
-                    File.Copy(GetApplicationPath() & "DB\" & NOME_REGISTRO, sCartella & sNome)
+                    File.Copy(GetApplicationPath() & "Template\" & NOME_REGISTRO, sCartella & sNome)
                 End If
             Else
                 If Not File.Exists(sPercorso) Then
