@@ -536,18 +536,6 @@ Public Class frmAnagraficaDipendente
                             sSQL2(0) = sSQL2(0) & rifUltimoAnno & "," & rifUltimoMese & ",1,0,0) "
 
                             Call Query_Execute_Trans(sSQL2, rifCodAzienda)
-                        Else
-                            If pFlAttivo Then
-                                ReDim sSQL2(1)
-
-                                sSQL2(0) = "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, "
-                                sSQL2(0) = sSQL2(0) & " Cod_qualifica, flAssicurato, m_Infortuni) "
-                                sSQL2(0) = sSQL2(0) & " Values (" & pIDDipendente & "," & rifIDPeriodo & ",1, "
-                                sSQL2(0) = sSQL2(0) & rifUltimoAnno & "," & rifUltimoMese & ",1,0,0) "
-
-                                Call Query_Execute_Trans(sSQL2, rifCodAzienda)
-
-                            End If
                         End If
                     End If
                 End If
