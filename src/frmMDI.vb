@@ -133,8 +133,10 @@ Public Class frmMDI
                         Connection_Execute(sSQL, Connessione, 0)
                     End If
 
-                    frmCompensi.Calcola_Compensi(Connessione)
-                    MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    ' Calcola_Compensi shows its own message when it fails.
+                    If frmCompensi.Calcola_Compensi(Connessione) Then
+                        MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    End If
 
                 Catch ex As Exception
                     MessageBox.Show("Errore nella fase di ricalcolo.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
