@@ -340,6 +340,9 @@ Partial Public Class frmCompensi
             cbbAnno.Items.Add(CStr(iAnno))
             cbbAnno_inf.Items.Add(CStr(iAnno))
         Next
+        ' The month pickers start on the declaration year.
+        cbbAnno.SelectedItem = CStr(rifUltimoAnno)
+        cbbAnno_inf.SelectedItem = CStr(rifUltimoAnno)
     End Sub
 
     ''' <summary>
@@ -359,17 +362,9 @@ Partial Public Class frmCompensi
             txtCompenso.Text = Format(IIf(.IsNull("Compenso"), 0, .Item("Compenso")), "0.00")
             txtImponibile.Text = Format(IIf(.IsNull("Imponibile"), 0, .Item("Imponibile")), "0.00")
 
-            If .IsNull("Cod_Qualifica") Then
-                cbbQualifica.SelectedIndex = -1
-            Else
-                cbbQualifica.SelectedValue = .Item("Cod_Qualifica")
-            End If
+            SelezionaCodice(cbbQualifica, .Item("Cod_Qualifica"))
             chkAssicurato.Checked = .Item("flAssicurato")
-            If .IsNull("Cod_ARP") Then
-                cbbRegimiPrevidenziali.SelectedIndex = -1
-            Else
-                cbbRegimiPrevidenziali.SelectedValue = .Item("Cod_ARP")
-            End If
+            SelezionaCodice(cbbRegimiPrevidenziali, .Item("Cod_ARP"))
             cbbRegimiPrevidenziali.Enabled = chkAssicurato.Checked
 
             CaricaPeriodi(lstPeriodiLavorati, "SELECT Mese_Cop, Anno_Cop FROM WMESIC WHERE ID_Compenso=" & .Item("ID_Compenso") & " ORDER BY Anno_Cop, Mese_Cop")
@@ -382,6 +377,19 @@ Partial Public Class frmCompensi
         cmdCompSucc.Enabled = iRiga < objCompensi.Rows.Count - 1
         cmdElimina.Enabled = True
         flFineLoad = True
+    End Sub
+
+    ''' <summary>
+    ''' Selects the combo row whose code equals vCodice compared as VB values (SelectedValue would
+    ''' need the very same numeric type); none for a null or an unknown code.
+    ''' </summary>
+    Private Sub SelezionaCodice(ByVal cbbCodici As ComboBox, ByVal vCodice As Object)
+        Dim tCodici As DataTable = cbbCodici.DataSource
+        cbbCodici.SelectedIndex = -1
+        If vCodice Is DBNull.Value Then Exit Sub
+        For i As Integer = 0 To tCodici.Rows.Count - 1
+            If tCodici.Rows(i).Item(cbbCodici.ValueMember) = vCodice Then cbbCodici.SelectedIndex = i
+        Next
     End Sub
 
     Private Sub CaricaPeriodi(ByVal lstPeriodi As ListBox, ByVal strSQL As String)
@@ -851,11 +859,7 @@ Partial Public Class frmCompensi
             If dtpFineEvento.Checked Then dtpFineEvento.Value = CDate(rEvento.Item("Data_fine_c"))
             dtpFineAnticipata.Checked = (rEvento.Item("Data_fine_a") & "") <> ""
             If dtpFineAnticipata.Checked Then dtpFineAnticipata.Value = CDate(rEvento.Item("Data_fine_a"))
-            If (rEvento.Item("Cod_evento") & "") = "" Then
-                cbbCausaFine.SelectedIndex = -1
-            Else
-                cbbCausaFine.SelectedValue = rEvento.Item("Cod_evento")
-            End If
+            SelezionaCodice(cbbCausaFine, rEvento.Item("Cod_evento"))
         End If
     End Sub
 
