@@ -170,12 +170,12 @@ Public Class frmInviaSegnalazioni
             lIDPeriodo = dtPeriodo.Rows(0)("IDPeriodo")
 
             ' The order matters: each child table is emptied while its parent rows still exist,
-            ' because the IN subqueries read RETRIBUZIONI and WCOMP. Deleting a parent first would
+            ' because the IN subqueries read WCOMP. Deleting a parent first would
             ' empty the subquery and leave the child rows of other periods in place.
+            ' EVENTI, RETRIBUZIONI, CREDITI_M and DEBITI_M no longer exist (Update60000): a period's
+            ' data are now STORICO_DIP, WCOMP with its children and EVENTI_GS; empty slots are skipped.
             Dim queries(9) As String
-            queries(0) = "DELETE * FROM EVENTI WHERE ID_Retribuzione IN ("
-            queries(0) = queries(0) & " SELECT ID_Retribuzione FROM RETRIBUZIONI WHERE ID_Periodo <> " & lIDPeriodo & ")"
-            queries(1) = "DELETE * FROM RETRIBUZIONI WHERE ID_Periodo <> " & lIDPeriodo
+            queries(0) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo <> " & lIDPeriodo
             queries(2) = "DELETE * FROM STORICO_DIP WHERE ID_Periodo <> " & lIDPeriodo
             queries(3) = "DELETE * FROM WMESIC WHERE ID_Compenso IN ("
             queries(3) = queries(3) & "SELECT ID_Compenso FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo & ")"
@@ -184,8 +184,6 @@ Public Class frmInviaSegnalazioni
             queries(5) = "DELETE * FROM WCONTR WHERE ID_Compenso IN ("
             queries(5) = queries(5) & "SELECT ID_Compenso FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo & ")"
             queries(6) = "DELETE * FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo
-            queries(7) = "DELETE * FROM CREDITI_M WHERE ID_Periodo <> " & lIDPeriodo
-            queries(8) = "DELETE * FROM DEBITI_M WHERE ID_Periodo <> " & lIDPeriodo
             queries(9) = "DELETE * FROM STORICO_AZ WHERE ID_Periodo <> " & lIDPeriodo
 
             ' The deletes run on the copy in the working folder, never on the database at
