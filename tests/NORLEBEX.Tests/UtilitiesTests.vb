@@ -1,5 +1,7 @@
 Imports System.IO
+Imports System.Net
 Imports System.Net.Sockets
+Imports ICSharpCode.SharpZipLib.Zip
 
 ''' <summary>
 ''' Utility: controllo versione all'avvio, Invia Segnalazioni, Compatta/Ripristina Archivio,
@@ -49,6 +51,152 @@ Public Class UtilitiesTests
 
         Dim sTesti As String = AvvioConServizio(Generic.GetAppVersion())
         Assert.DoesNotContain("CONTROLLO VERSIONE", sTesti)
+    End Sub
+
+    <Fact>
+    Public Sub InviaSegnalazioni_SpedisceLoZipAlSupportoOppureOffreDiSalvarlo()
+        TestEnv.Reset()
+        TestEnv.NewCompany("0001", 2024, 3)
+        Dim lPeriodo As Long = Main.rifIDPeriodo
+        ManageDB.Query_Execute("INSERT INTO STORICO_AZ (Anno_Rif, Mese_Rif, flGP, flGS, Cod_Contribuzione, Cod_Contratto) VALUES (2024, 4, 0, -1, 99, 1)", "0001")
+        Generic.RegistraErrore("0001", "frmCompensi", "cmdSalva_Click", 5, "Errore di prova")
+        Assert.True(Dns.GetHostAddresses("pop.impresasemplice.it").All(Function(a) IPAddress.IsLoopback(a)), "il file hosts deve portare il server SMTP su 127.0.0.1")
+        Dim frm As frmInviaSegnalazioni = NORLEBEX.My.MyProject.Forms.frmInviaSegnalazioni
+        frm.Show()
+        frm.txtEmail.Text = "ufficio@azienda.example"
+
+        ' Nessun server: la mail non parte e si offre di salvare lo zip.
+        Using box As New MessageBoxAnswers(DialogResult.No)
+            frm.cmdInvia.PerformClick()
+            Assert.Contains("Impossibile inviare la comunicazione per email.", box.AllText())
+        End Using
+
+        Dim sPosta As String = Path.Combine(Path.GetTempPath(), "norlebex-posta-" & Guid.NewGuid().ToString("N"))
+        Dim smtp As Process = AvviaSostituto("SmtpServer.exe", """" & sPosta & """ 25", 25)
+        Try
+            Using box As New MessageBoxAnswers()
+                frm.cmdInvia.PerformClick()
+                Assert.Contains("Comunicazione inviata con successo.", box.AllText())
+            End Using
+        Finally
+            smtp.Kill()
+            smtp.WaitForExit()
+        End Try
+
+        Dim sMessaggio As String = Directory.GetDirectories(sPosta).Single()
+        Assert.Contains("supporto@assistenza.example", File.ReadAllText(Path.Combine(sMessaggio, "messaggio.eml")))
+        Dim sCopia As String = Path.Combine(sPosta, "copia.mdb")
+        Using zip As New ZipFile(Directory.GetFiles(sMessaggio, "Segnalazione_*.zip").Single())
+            Dim nomi As List(Of String) = zip.Cast(Of ZipEntry).Select(Function(z) z.Name).ToList()
+            Assert.Contains(nomi, Function(n) n.StartsWith("DasmErrori_") AndAlso n.EndsWith(".xml"))
+            Dim voce As ZipEntry = zip.Cast(Of ZipEntry).Single(Function(z) z.Name.StartsWith("0001_MDBPeriodo_"))
+            Using sIn As Stream = zip.GetInputStream(voce), sOut As FileStream = File.Create(sCopia)
+                sIn.CopyTo(sOut)
+            End Using
+        End Using
+        ' La copia dell'archivio tiene solo il periodo dell'errore.
+        Dim dt As New DataTable
+        ManageDB.OldDASM_Query_Select("SELECT ID_Periodo FROM STORICO_AZ", sCopia, dt)
+        Assert.Equal({lPeriodo}, dt.Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))).ToArray())
+        frm.Close()
+        Directory.Delete(sPosta, True)
+    End Sub
+
+    <Fact>
+    Public Sub CompattaArchivio_SalvaUnaCopiaECompattaLArchivioScelto()
+        TestEnv.Reset()
+        Dim sFile As String = TestEnv.NewCompany("0001", 2024, 3)
+        Dim frm As frmRipristinaArchivio = NORLEBEX.My.MyProject.Forms.frmRipristinaArchivio
+        frm.Show()
+        Using box As New MessageBoxAnswers(DialogResult.Yes)
+            frm.lstArchivi.Items(1).Selected = True
+            frm.cmdCompatta.PerformClick()
+            Assert.Contains("Operazione effettuata correttamente", box.AllText())
+        End Using
+        Assert.True(File.Exists(Path.Combine(TestEnv.AppDir, "BCK_DB", "dbDASM0001C.mdb")))
+        Dim dt As New DataTable
+        ManageDB.Query_Select("SELECT Cod_Azienda FROM AZIENDA", "0001", dt)
+        Assert.Equal("0001", dt.Rows(0)(0))
+
+        ' Un archivio registrato ma assente non si compatta.
+        File.Delete(sFile)
+        Using box As New MessageBoxAnswers()
+            frm.cmdCompatta.PerformClick()
+            Assert.Contains("Archivio non trovato", box.AllText())
+        End Using
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PassaggioAdAltraAzienda_SpostaICollaboratoriNelloStessoMese()
+        TestEnv.Reset()
+        TestEnv.NewCompany("0003", 2024, 4)
+        TestEnv.NewCompany("0002", 2024, 3)
+        TestEnv.NewCompany("0001", 2024, 3)
+        Dim sIns(3) As String
+        sIns(0) = "INSERT INTO DIPENDENTI (Cod_fiscale, Cognome, Nome) VALUES ('RSSMRA80A01H501U', 'ROSSI', 'MARIO')"
+        sIns(1) = "INSERT INTO STORICO_DIP (id_Dipendente, ID_Periodo, Attivo, Nuovo, Modificato, flDipendente, flCoCoCo) SELECT id_Dipendente, " & Main.rifIDPeriodo & ", -1, -1, -1, 0, -1 FROM DIPENDENTI"
+        sIns(2) = "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_Qualifica, Compenso, Imponibile, nMesi, flAssicurato, m_Infortuni, Modificato) SELECT id_Dipendente, " & Main.rifIDPeriodo & ", 1, 2024, 3, 1, 1000, 1000, 1, 0, 0, 0 FROM DIPENDENTI"
+        sIns(3) = "INSERT INTO WMESIC (id_Compenso, Mese_Cop, Anno_Cop) SELECT id_Compenso, 3, 2024 FROM WCOMP"
+        ManageDB.Query_Execute_Trans(sIns, "0001")
+
+        Dim frm As frmSpostaDipendenti = NORLEBEX.My.MyProject.Forms.frmSpostaDipendenti
+        frm.Show()
+        frm.lstDipendenti.Items(0).Checked = True
+        ' Azienda 0003 non ha il mese 03/2024: niente passa.
+        Using box As New MessageBoxAnswers(DialogResult.Yes)
+            frm.cbbAziende.SelectedIndex = 1
+            frm.cmdSposta.PerformClick()
+            Assert.Contains("L'Azienda di destinazione non ha il periodo 03/2024", box.AllText())
+        End Using
+        Using box As New MessageBoxAnswers(DialogResult.Yes)
+            frm.cbbAziende.SelectedIndex = 0
+            frm.cmdSposta.PerformClick()
+            Assert.Contains("ROSSI MARIO", box.AllText())
+        End Using
+        Assert.Equal(0, frm.lstDipendenti.Items.Count)
+        frm.Close()
+
+        Dim dt As New DataTable
+        ManageDB.Query_Select("SELECT WCOMP.Compenso, WMESIC.Mese_Cop FROM ((DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente) INNER JOIN WCOMP ON WCOMP.id_Dipendente = DIPENDENTI.id_Dipendente AND WCOMP.ID_Periodo = STORICO_DIP.ID_Periodo) INNER JOIN WMESIC ON WMESIC.id_Compenso = WCOMP.id_Compenso WHERE DIPENDENTI.Cod_fiscale = 'RSSMRA80A01H501U'", "0002", dt)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(1000.0, CDbl(dt.Rows(0)("Compenso")))
+        dt = New DataTable
+        ManageDB.Query_Select("SELECT id_Compenso FROM WCOMP UNION ALL SELECT id_Dipendente FROM STORICO_DIP", "0001", dt)
+        Assert.Equal(0, dt.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AggiornaTabelle_RiprendeLeTabelleDiBaseSoloDaUnModelloDellaStessaVersione()
+        TestEnv.Reset()
+        TestEnv.NewCompany("0001", 2024, 3)
+        Dim mdi As frmMDI = NORLEBEX.My.MyProject.Forms.frmMDI
+        ' Aperta un'azienda, frmPeriodo abilita la voce.
+        mdi.AggiornaTabelleToolStripMenuItem.Enabled = True
+        ManageDB.Query_Execute("DELETE * FROM TabWQUAL", "0001")
+        Using box As New MessageBoxAnswers(DialogResult.Yes)
+            mdi.AggiornaTabelleToolStripMenuItem.PerformClick()
+            Assert.Contains("Aggiornamento effettuato correttamente.", box.AllText())
+        End Using
+        Dim dtModello As New DataTable, dt As New DataTable
+        ManageDB.Query_Select_Template("SELECT Cod_Qualifica FROM TabWQUAL", dtModello)
+        ManageDB.Query_Select("SELECT Cod_Qualifica FROM TabWQUAL", "0001", dt)
+        Assert.True(dtModello.Rows.Count > 0)
+        Assert.Equal(dtModello.Rows.Count, dt.Rows.Count)
+
+        ' Un modello di un'altra versione viene rifiutato e le tabelle restano come sono.
+        Using cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(TestEnv.AppDir, "Template", "dbNORLEBEXBase.mdb"))
+            cn.Open()
+            ManageDB.Connection_Execute("UPDATE AZIENDA SET Versione = '05.06.03'", cn)
+        End Using
+        ManageDB.Query_Execute("DELETE * FROM TabWQUAL", "0001")
+        Using box As New MessageBoxAnswers(DialogResult.Yes)
+            mdi.AggiornaTabelleToolStripMenuItem.PerformClick()
+            Assert.Equal({"Procedere con l'aggiornamento delle tabelle di base?", "Versioni incongruenti tra applicazione ed archivio di base." & vbLf & "Impossibile effettuare l'aggiornamento"}, box.Texts)
+        End Using
+        dt = New DataTable
+        ManageDB.Query_Select("SELECT Cod_Qualifica FROM TabWQUAL", "0001", dt)
+        Assert.Equal(0, dt.Rows.Count)
     End Sub
 
 End Class
