@@ -44,6 +44,19 @@ Public Class UtilitiesTests
         End Try
     End Function
 
+    ''' <summary>frmMDI aperto come all'avvio: le finestre figlie si vedono (e si usano) solo dentro di lui.</summary>
+    Private Shared Function ApriMDI() As frmMDI
+        Using box As New MessageBoxAnswers()
+            NORLEBEX.My.MyProject.Forms.frmMDI.Show()
+        End Using
+        Return NORLEBEX.My.MyProject.Forms.frmMDI
+    End Function
+
+    Private Shared Sub ChiudiMDI()
+        NORLEBEX.My.MyProject.Forms.frmMDI.Close()
+        NORLEBEX.My.MyProject.Forms.frmMDI.Dispose()
+    End Sub
+
     <Fact>
     Public Sub ControlloVersione_AvvisaSoloDiUnaVersionePiuNuova()
         Dim v As Version = GetType(frmMDI).Assembly.GetName().Version
@@ -61,6 +74,7 @@ Public Class UtilitiesTests
         ManageDB.Query_Execute("INSERT INTO STORICO_AZ (Anno_Rif, Mese_Rif, flGP, flGS, Cod_Contribuzione, Cod_Contratto) VALUES (2024, 4, 0, -1, 99, 1)", "0001")
         Generic.RegistraErrore("0001", "frmCompensi", "cmdSalva_Click", 5, "Errore di prova")
         Assert.True(Dns.GetHostAddresses("pop.impresasemplice.it").All(Function(a) IPAddress.IsLoopback(a)), "il file hosts deve portare il server SMTP su 127.0.0.1")
+        ApriMDI()
         Dim frm As frmInviaSegnalazioni = NORLEBEX.My.MyProject.Forms.frmInviaSegnalazioni
         frm.Show()
         frm.txtEmail.Text = "ufficio@azienda.example"
@@ -88,8 +102,8 @@ Public Class UtilitiesTests
         Dim sCopia As String = Path.Combine(sPosta, "copia.mdb")
         Using zip As New ZipFile(Directory.GetFiles(sMessaggio, "Segnalazione_*.zip").Single())
             Dim nomi As List(Of String) = zip.Cast(Of ZipEntry).Select(Function(z) z.Name).ToList()
-            Assert.Contains(nomi, Function(n) n.StartsWith("DasmErrori_") AndAlso n.EndsWith(".xml"))
-            Dim voce As ZipEntry = zip.Cast(Of ZipEntry).Single(Function(z) z.Name.StartsWith("0001_MDBPeriodo_"))
+            Assert.Contains(nomi, Function(n) n.Contains("/dasmerrori_") AndAlso n.EndsWith(".xml"))
+            Dim voce As ZipEntry = zip.Cast(Of ZipEntry).Single(Function(z) z.Name.Contains("/0001_mdbperiodo_"))
             Using sIn As Stream = zip.GetInputStream(voce), sOut As FileStream = File.Create(sCopia)
                 sIn.CopyTo(sOut)
             End Using
@@ -98,7 +112,7 @@ Public Class UtilitiesTests
         Dim dt As New DataTable
         ManageDB.OldDASM_Query_Select("SELECT ID_Periodo FROM STORICO_AZ", sCopia, dt)
         Assert.Equal({lPeriodo}, dt.Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))).ToArray())
-        frm.Close()
+        ChiudiMDI()
         Directory.Delete(sPosta, True)
     End Sub
 
@@ -106,6 +120,7 @@ Public Class UtilitiesTests
     Public Sub CompattaArchivio_SalvaUnaCopiaECompattaLArchivioScelto()
         TestEnv.Reset()
         Dim sFile As String = TestEnv.NewCompany("0001", 2024, 3)
+        ApriMDI()
         Dim frm As frmRipristinaArchivio = NORLEBEX.My.MyProject.Forms.frmRipristinaArchivio
         frm.Show()
         Using box As New MessageBoxAnswers(DialogResult.Yes)
@@ -124,7 +139,7 @@ Public Class UtilitiesTests
             frm.cmdCompatta.PerformClick()
             Assert.Contains("Archivio non trovato", box.AllText())
         End Using
-        frm.Close()
+        ChiudiMDI()
     End Sub
 
     <Fact>
@@ -185,10 +200,7 @@ Public Class UtilitiesTests
         Assert.Equal(dtModello.Rows.Count, dt.Rows.Count)
 
         ' Un modello di un'altra versione viene rifiutato e le tabelle restano come sono.
-        Using cn As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(TestEnv.AppDir, "Template", "dbNORLEBEXBase.mdb"))
-            cn.Open()
-            ManageDB.Connection_Execute("UPDATE AZIENDA SET Versione = '05.06.03'", cn)
-        End Using
+        ManageDB.Query_Execute_Trans_MDBPeriodo({"UPDATE AZIENDA SET Versione = '05.06.03'"}, Path.Combine(TestEnv.AppDir, "Template", "dbNORLEBEXBase.mdb"))
         ManageDB.Query_Execute("DELETE * FROM TabWQUAL", "0001")
         Using box As New MessageBoxAnswers(DialogResult.Yes)
             mdi.AggiornaTabelleToolStripMenuItem.PerformClick()
