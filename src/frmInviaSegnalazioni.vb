@@ -112,6 +112,7 @@ Public Class frmInviaSegnalazioni
             End If
 
             Me.Close()
+            frmElencoAziende.MdiParent = frmMDI
             frmElencoAziende.Show()
         Catch ex As Exception
             RegistraErrore(rifCodAzienda, Me.Name, "cmdInvia_Click", Err.Number, Err.Description)
@@ -329,6 +330,7 @@ Public Class frmInviaSegnalazioni
         Me.Close()
         Me.Dispose()
 
+        frmElencoAziende.MdiParent = frmMDI
         frmElencoAziende.Show()
     End Sub
 

@@ -101,6 +101,9 @@ Public Class frmMDI
             frmSelezionaDB.Show()
         Else
             'Invia segnalazioni
+            ' MdiParent before Show: under Mono a form made MDI child in its own Load (handle already
+            ' created) keeps a stray window whose events, once the form is closed, reach a disposed form.
+            frmInviaSegnalazioni.MdiParent = Me
             frmInviaSegnalazioni.Show()
         End If
 
@@ -158,6 +161,7 @@ Public Class frmMDI
     Private Sub RipristinaArchivioToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RipristinaArchivioToolStripMenuItem.Click
         CloseOpenForms()
 
+        frmRipristinaArchivio.MdiParent = Me
         frmRipristinaArchivio.Show()
     End Sub
 

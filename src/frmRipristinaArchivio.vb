@@ -88,6 +88,7 @@ Public Class frmRipristinaArchivio
         Me.Close()
         Me.Dispose()
 
+        frmElencoAziende.MdiParent = frmMDI
         frmElencoAziende.Show()
     End Sub
 

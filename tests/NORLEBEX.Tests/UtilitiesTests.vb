@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports ICSharpCode.SharpZipLib.Zip
 
 ''' <summary>
@@ -10,27 +9,22 @@ Imports ICSharpCode.SharpZipLib.Zip
 ''' </summary>
 Public Class UtilitiesTests
 
-    ''' <summary>Avvia un sostituto (exe copiato accanto ai test) e aspetta che ascolti sulla porta.</summary>
-    Private Shared Function AvviaSostituto(ByVal sExe As String, ByVal sArgomenti As String, ByVal iPorta As Integer) As Process
-        Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sExe) & """ " & sArgomenti) With {.UseShellExecute = False})
-        For i As Integer = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", iPorta)
-                    Return p
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        p.Kill()
-        Throw New Exception(sExe & " non risponde sulla porta " & iPorta)
+    ''' <summary>
+    ''' Avvia un sostituto (exe copiato accanto ai test) e aspetta che scriva d'essere in ascolto: se la
+    ''' porta è già presa da un altro, esce senza scriverlo e il test si ferma qui.
+    ''' </summary>
+    Private Shared Function AvviaSostituto(ByVal sExe As String, ByVal sArgomenti As String) As Process
+        Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sExe) & """ " & sArgomenti) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim sRiga As String = p.StandardOutput.ReadLine()
+        If sRiga Is Nothing OrElse Not sRiga.Contains("in ascolto") Then Assert.Fail(sExe & " non si è avviato: " & p.StandardError.ReadToEnd())
+        Return p
     End Function
 
     ''' <summary>frmMDI_Load come all'avvio; i testi dei messaggi mostrati.</summary>
     Private Shared Function AvvioConServizio(ByVal sUltimaVersione As String) As String
         Dim proxy As String = Environment.GetEnvironmentVariable("http_proxy")
         Assert.True(proxy IsNot Nothing AndAlso New Uri(proxy).Host = "127.0.0.1", "http_proxy deve puntare al sostituto del servizio su 127.0.0.1")
-        Dim servizio As Process = AvviaSostituto("UltimaVersioneDASM.exe", sUltimaVersione & " " & New Uri(proxy).Port, New Uri(proxy).Port)
+        Dim servizio As Process = AvviaSostituto("UltimaVersioneDASM.exe", sUltimaVersione & " " & New Uri(proxy).Port)
         Try
             Using box As New MessageBoxAnswers()
                 NORLEBEX.My.MyProject.Forms.frmMDI.Show()
@@ -59,6 +53,7 @@ Public Class UtilitiesTests
 
     <Fact>
     Public Sub ControlloVersione_AvvisaSoloDiUnaVersionePiuNuova()
+        TestEnv.Reset()
         Dim v As Version = GetType(frmMDI).Assembly.GetName().Version
         Assert.Contains("è stata rilasciata una nuova versione", AvvioConServizio(Main.zPad(v.Major, 2) & "." & Main.zPad(v.Minor, 2) & "." & Main.zPad(v.Revision + 1, 2)))
 
@@ -85,8 +80,10 @@ Public Class UtilitiesTests
             Assert.Contains("Impossibile inviare la comunicazione per email.", box.AllText())
         End Using
 
+        ' Ogni invio ha la sua cartella al secondo: il secondo tentativo viene un secondo dopo.
+        Threading.Thread.Sleep(1100)
         Dim sPosta As String = Path.Combine(Path.GetTempPath(), "norlebex-posta-" & Guid.NewGuid().ToString("N"))
-        Dim smtp As Process = AvviaSostituto("SmtpServer.exe", """" & sPosta & """ 25", 25)
+        Dim smtp As Process = AvviaSostituto("SmtpServer.exe", """" & sPosta & """ 25")
         Try
             Using box As New MessageBoxAnswers()
                 frm.cmdInvia.PerformClick()
