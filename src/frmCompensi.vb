@@ -385,6 +385,8 @@ Partial Public Class frmCompensi
     ''' </summary>
     Private Sub SelezionaCodice(ByVal cbbCodici As ComboBox, ByVal vCodice As Object)
         Dim tCodici As DataTable = cbbCodici.DataSource
+        ' A bound combo moved off a row goes to row 0 on the first -1: the second one clears it.
+        cbbCodici.SelectedIndex = -1
         cbbCodici.SelectedIndex = -1
         If vCodice Is DBNull.Value Then Exit Sub
         For i As Integer = 0 To tCodici.Rows.Count - 1
@@ -850,7 +852,7 @@ Partial Public Class frmCompensi
             dtpFineEvento.Checked = False
             dtpFineAnticipata.Value = Today
             dtpFineAnticipata.Checked = False
-            cbbCausaFine.SelectedIndex = -1
+            SelezionaCodice(cbbCausaFine, DBNull.Value)
         Else
             Dim rEvento As DataRow = lstEventi.SelectedItems(0).Tag
             cbbTipoImpiego.SelectedIndex = IIf(rEvento.Item("TipoImpiego") = "D", 0, 1)
