@@ -1,42 +1,26 @@
 Imports System.Data
 Imports System.IO
-Imports Mono.Data.Sqlite
 
 Public Class DataAccessTests
 
-    Private Shared ReadOnly DbDir As String = Path.Combine(Path.GetTempPath(), "norlebex-data-tests")
-
     ''' <summary>
-    ''' A fresh registry (Registro.mdb) and company archive 0001 (stored as DBDASM0001C.MDB, to be
-    ''' found without regard to case) as SQLite files, and IniDasm.xml beside NORLEBEX.exe.
+    ''' A fresh environment with company 0001 (its file renamed DBDASM0001C.MDB, to be found without
+    ''' regard to case) holding three collaborators, their period rows and compensation rows.
     ''' </summary>
     Private Shared Sub Ambiente()
-        If Directory.Exists(DbDir) Then Directory.Delete(DbDir, True)
-        Directory.CreateDirectory(DbDir)
-        File.WriteAllText(Generic.GetApplicationPath().Replace("\", "/") & "IniDasm.xml",
-            "<Dasm><LocazioneDB>" & DbDir & "/</LocazioneDB><NomeDbRegistro>Registro.mdb</NomeDbRegistro><PercorsoExport /><PercorsoImport /><PercorsoOldDasm /></Dasm>")
-        Crea("Registro.mdb", "CREATE TABLE AZIENDE (CodAzienda TEXT(4), RagioneSociale TEXT(50), UltimoMese TEXT(2), UltimoAnno TEXT(4), tipoRAI TEXT(1) DEFAULT 'C');" &
-            "CREATE TABLE VERSIONE (Major LONG, Minor LONG, Revision LONG); INSERT INTO VERSIONE VALUES (6, 0, 1);" &
-            "CREATE TABLE ERRORI (Data DATETIME, Cod_azienda TEXT(10), versioneDASM TEXT(8), Modulo TEXT(50), Descr_Evento TEXT(50), Cod_Errore LONG, Desc_Errore MEMO, IDPeriodo LONG);" &
-            "INSERT INTO AZIENDE (CodAzienda, RagioneSociale) VALUES ('0001', 'Alfa')")
-        Crea("DBDASM0001C.MDB", "CREATE TABLE DIPENDENTI (id_Dipendente INTEGER PRIMARY KEY AUTOINCREMENT, Cognome TEXT(25), Nome TEXT(15), Data_nascita TEXT(10));" &
-            "CREATE TABLE STORICO_DIP (id_Dipendente LONG, ID_Periodo LONG, Attivo YESNO, TotaleImponibile DOUBLE);" &
-            "CREATE TABLE WCOMP (id_Compenso INTEGER PRIMARY KEY AUTOINCREMENT, id_Dipendente LONG, ID_Periodo LONG, Compenso DOUBLE);" &
-            "INSERT INTO DIPENDENTI (Cognome, Nome, Data_nascita) VALUES ('Rossi', 'Mario', '31/01/1970'), ('bianchi', NULL, '15/06/1985'), ('Verdi', 'Anna', '02/03/1960');" &
-            "INSERT INTO STORICO_DIP VALUES (1, 10, -1, 1234.56), (2, 10, 0, 0.1), (3, 11, -1, 7);" &
-            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Compenso) VALUES (1, 10, 100), (1, 10, 200), (2, 10, 50), (3, 11, 10)")
-        Main.rifCodAzienda = "0001"
-        Main.rifTipoRAI = "C"
-        Main.rifIDPeriodo = 10
-    End Sub
-
-    Private Shared Sub Crea(ByVal sNome As String, ByVal sDDL As String)
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(DbDir, sNome))
-            cn.Open()
-            Using cmd As New SqliteCommand(sDDL, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestEnv.Reset()
+        Dim sFile As String = TestEnv.NewCompany("0001", 2024, 3)
+        File.Move(sFile, Path.Combine(Path.GetDirectoryName(sFile), "DBDASM0001C.MDB"))
+        ManageDB.Query_Execute_Trans({"INSERT INTO DIPENDENTI (Cognome, Nome, Data_nascita) VALUES ('Rossi', 'Mario', '31/01/1970')",
+            "INSERT INTO DIPENDENTI (Cognome, Nome, Data_nascita) VALUES ('bianchi', NULL, '15/06/1985')",
+            "INSERT INTO DIPENDENTI (Cognome, Nome, Data_nascita) VALUES ('Verdi', 'Anna', '02/03/1960')",
+            "INSERT INTO STORICO_DIP (id_Dipendente, ID_Periodo, Attivo, TotaleImponibile) VALUES (1, 10, -1, 1234.56)",
+            "INSERT INTO STORICO_DIP (id_Dipendente, ID_Periodo, Attivo, TotaleImponibile) VALUES (2, 10, 0, 0.1)",
+            "INSERT INTO STORICO_DIP (id_Dipendente, ID_Periodo, Attivo, TotaleImponibile) VALUES (3, 11, -1, 7)",
+            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Compenso) VALUES (1, 10, 100)",
+            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Compenso) VALUES (1, 10, 200)",
+            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Compenso) VALUES (2, 10, 50)",
+            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Compenso) VALUES (3, 11, 10)"}, "0001")
     End Sub
 
     Private Shared Function Seleziona(ByVal sSql As String, Optional ByVal sPos As String = "0001") As DataTable
@@ -66,7 +50,7 @@ Public Class DataAccessTests
         Assert.Equal("Query_Execute_Trans", dt.Rows(0)("Descr_Evento"))
         Assert.Contains("INSERT INTO NONESISTE", CStr(dt.Rows(0)("Desc_Errore")))
         Assert.InRange(CDate(dt.Rows(0)("Data")), Now.AddMinutes(-1), Now.AddMinutes(1))
-        Assert.Equal(10, dt.Rows(0)("IDPeriodo"))
+        Assert.Equal(CInt(Main.rifIDPeriodo), dt.Rows(0)("IDPeriodo"))
     End Sub
 
     <Fact>
@@ -85,7 +69,7 @@ Public Class DataAccessTests
         Assert.Equal(2, dt.Rows.Count)
 
         Assert.ThrowsAny(Of Exception)(Sub() ManageDB.OpenDBConnection("0009"))
-        Assert.False(File.Exists(Path.Combine(DbDir, "dbDASM0009C.mdb")))
+        Assert.False(File.Exists(Path.Combine(TestEnv.AppDir, "DB", "dbDASM0009C.mdb")))
     End Sub
 
     <Fact>
@@ -146,12 +130,12 @@ Public Class DataAccessTests
     <Fact>
     Public Sub Dialect_UpgradeDDLRunsInOneTransaction()
         Ambiente()
-        Assert.True(ManageDB.Query_Execute_Trans({"ALTER TABLE WCOMP ADD COLUMN m_Infortuni integer", "UPDATE WCOMP set m_Infortuni = 0",
-            " CREATE TABLE EVENTI_GS (Id_Periodo long NOT NULL,Id_Evento AUTOINCREMENT, Id_Dipendente long NOT NULL,Data_inizio_c text(10), Cod_evento text(3));",
-            "ALTER TABLE EVENTI_GS ADD COLUMN  TipoImpiego text(1) not null",
-            "CREATE UNIQUE INDEX PrimaryKey ON WCOMP (id_Dipendente, id_Compenso) With PRIMARY",
-            "INSERT INTO EVENTI_GS (Id_Periodo, Id_Dipendente, Cod_evento) VALUES (10, 1, 'a01')", " DROP TABLE STORICO_DIP"}, "0001"))
-        Dim dt As DataTable = Seleziona("SELECT * FROM EVENTI_GS WHERE Cod_evento = 'A01'")
+        Assert.True(ManageDB.Query_Execute_Trans({"ALTER TABLE WMESIC ADD COLUMN m_Infortuni integer", "UPDATE WMESIC set m_Infortuni = 0",
+            " CREATE TABLE EVENTI_T (Id_Periodo long NOT NULL,Id_Evento AUTOINCREMENT, Id_Dipendente long NOT NULL,Data_inizio_c text(10), Cod_evento text(3));",
+            "ALTER TABLE EVENTI_T ADD COLUMN  TipoImpiego text(1) not null",
+            "CREATE UNIQUE INDEX Prova ON WCOMP (id_Dipendente, id_Compenso) With PRIMARY",
+            "INSERT INTO EVENTI_T (Id_Periodo, Id_Dipendente, Cod_evento) VALUES (10, 1, 'a01')", " DROP TABLE STORICO_DIP"}, "0001"))
+        Dim dt As DataTable = Seleziona("SELECT * FROM EVENTI_T WHERE Cod_evento = 'A01'")
         Assert.Equal(1, dt.Rows(0)("Id_Evento"))
         Assert.Equal("", dt.Rows(0)("TipoImpiego"))
         Assert.ThrowsAny(Of Exception)(Sub() ManageDB.Query_Execute_Trans({"DROP TABLE WCOMP", "DROP TABLE STORICO_DIP"}, "0001"))
@@ -164,10 +148,10 @@ Public Class DataAccessTests
         Dim sArchivio As String = Generic.GetLocazioneDB() & "dbDASM0001C.mdb"
         Dim sCopia As String = Generic.GetLocazioneDB() & "Repair.mdb"
         Generic.RepairMDB(sArchivio, sCopia)
-        Assert.False(File.Exists(Path.Combine(DbDir, "Repair.mdb")))
+        Assert.False(File.Exists(Path.Combine(TestEnv.AppDir, "DB", "Repair.mdb")))
         Assert.Equal(3, Seleziona("SELECT * FROM DIPENDENTI").Rows.Count)
         ' As with JRO, the destination must not exist.
-        File.WriteAllText(Path.Combine(DbDir, "Repair.mdb"), "")
+        File.WriteAllText(Path.Combine(TestEnv.AppDir, "DB", "Repair.mdb"), "")
         Assert.ThrowsAny(Of Exception)(Sub() Generic.RepairMDB(sArchivio, sCopia))
         Assert.Equal(3, Seleziona("SELECT * FROM DIPENDENTI").Rows.Count)
     End Sub
