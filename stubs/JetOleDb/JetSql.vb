@@ -43,6 +43,8 @@ Namespace Global.System.Data.OleDb
             If lista.Count = 0 Then Return sSql
             Dim bDDL As Boolean = lista(0).Es("CREATE") OrElse lista(0).Es("ALTER") OrElse lista(0).Es("DROP")
             If bDDL Then
+                ' The column types read for the translation change with the tables.
+                If conn IsNot Nothing Then conn.Schema = Nothing
                 lista = TraduciDDL(lista)
             Else
                 If lista(0).Es("DELETE") Then lista = TraduciDelete(lista)
