@@ -268,7 +268,7 @@ INSERT INTO TabWQUAL (Cod_Qualifica, Des_Qualifica) VALUES (1, 'Collaboratore co
 INSERT INTO TabWQUAL (Cod_Qualifica, Des_Qualifica) VALUES (2, 'Collaboratore coordinato e continuativo direttore');
 INSERT INTO TabWQUAL (Cod_Qualifica, Des_Qualifica) VALUES (3, 'Collaboratore etero-organizzato');
 
--- Valori delle aliquote (percentuali) in vigore dal mese Mese_Dec dell'anno Anno_Dec.
+-- Valori delle aliquote in vigore dal mese Mese_Dec dell'anno Anno_Dec: percentuali dell'imponibile; INFOR in euro per mese di infortunio.
 CREATE TABLE TabWVALI (
   Cod_aliq  TEXT(5),
   Anno_Dec  LONG,
