@@ -6,6 +6,13 @@ Public Class frmElencoAziende
     ''' </summary>
     Dim sortColumn As Integer = -1
 
+    Public Sub New()
+        InitializeComponent()
+        ' MDI child before its window is made: under Mono a form that becomes a child only in its
+        ' Load keeps its first window, which gets messages after the form is closed.
+        MdiParent = frmMDI
+    End Sub
+
     Private Sub frmElencoAziende_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' Utility menu entries that need an open company are disabled while the register is

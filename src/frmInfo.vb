@@ -3,8 +3,14 @@
 ''' </summary>
 Public Class frmInfo
 
-    Private Sub frmInfo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Public Sub New()
+        InitializeComponent()
+        ' MDI child before its window is made: under Mono a form that becomes a child only in its
+        ' Load keeps its first window, which gets messages after the form is closed.
         MdiParent = frmMDI
+    End Sub
+
+    Private Sub frmInfo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblProgramma.Text = My.Application.Info.ProductName & " - " & My.Application.Info.Description
         lblVersione.Text = "Versione " & GetAppVersion()
         Try

@@ -14,8 +14,14 @@ Public Class frmSelezionaDB
     ''' </summary>
     Private Const NOME_REGISTRO As String = "dbRegistro.mdb"
 
-    Private Sub frmSelezionaDB_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Public Sub New()
+        InitializeComponent()
+        ' MDI child before its window is made: under Mono a form that becomes a child only in its
+        ' Load keeps its first window, which gets messages after the form is closed.
         MdiParent = frmMDI
+    End Sub
+
+    Private Sub frmSelezionaDB_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Si propone il registro indicato dal file di inizializzazione, se leggibile.
         Try
             txtRegistro.Text = GetLocazioneDB() & GetNomeDBregistro()
