@@ -4,9 +4,16 @@
 ''' company register.
 ''' </summary>
 Public Class frmMain
+    ''' <summary>
+    ''' MDI child of frmMDI from the start: made one in Load, under Mono the form leaves a second
+    ''' window behind that fails once the form is closed.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        MdiParent = frmMDI
+    End Sub
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        MdiParent = frmMDI
         MostraAzienda()
     End Sub
 

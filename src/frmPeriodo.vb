@@ -5,13 +5,21 @@
 ''' </summary>
 Public Class frmPeriodo
     ''' <summary>
+    ''' MDI child of frmMDI from the start: made one in Load, under Mono the form leaves a second
+    ''' window behind that fails once the form is closed.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        MdiParent = frmMDI
+    End Sub
+
+    ''' <summary>
     ''' The STORICO_AZ rows in the order of lstPeriodi, so the list index is the row index.
     ''' </summary>
     Dim tPeriodi As New DataTable
 
     Private Sub frmPeriodo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            MdiParent = frmMDI
             LoadPeriodi()
         Catch ex As Exception
             RegistraErrore(rifCodAzienda, Me.Name, "frmPeriodo_Load", Err.Number, Err.Description)

@@ -4,8 +4,12 @@
 ''' the surname range frmAnagraficaDipendente keeps to when it moves to the next collaborator.
 ''' </summary>
 Public Class frmQuadriRedazionali
-
-    Private Sub frmQuadriRedazionali_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    ''' <summary>
+    ''' MDI child of frmMDI from the start: made one in Load, under Mono the form leaves a second
+    ''' window behind that fails once the form is closed.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
         MdiParent = frmMDI
     End Sub
 
