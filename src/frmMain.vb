@@ -61,7 +61,9 @@ Public Class frmMain
 
     Private Sub cmdTotaliStampe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTotaliStampe.Click
         Try
-            frmTotaliStampe.ShowDialog()
+            ' Owned by the MDI window, not modal: its Chiudi disposes the form before closing it,
+            ' which under Mono leaves a dialog's modal loop waiting.
+            frmTotaliStampe.Show(frmMDI)
         Catch ex As Exception
             RegistraErrore(rifCodAzienda, Me.Name, "cmdTotaliStampe_Click", Err.Number, Err.Description)
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Dasm.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
