@@ -1,5 +1,6 @@
 ''' <summary>
-''' Sorts the rows of a ListView by the text of one column, reversed when the order is Descending.
+''' Sorts the rows of a ListView by the text of one column (by value when both are numbers), reversed
+''' when the order is Descending.
 ''' Used by the company list and by the list of pay records in Totali e Stampe.
 ''' </summary>
 Public Class ListViewItemComparer
@@ -14,7 +15,15 @@ Public Class ListViewItemComparer
     End Sub
 
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-        Dim returnVal As Integer = String.Compare(CType(x, ListViewItem).SubItems(col).Text, CType(y, ListViewItem).SubItems(col).Text)
+        Dim sX As String = CType(x, ListViewItem).SubItems(col).Text
+        Dim sY As String = CType(y, ListViewItem).SubItems(col).Text
+        Dim returnVal As Integer
+        ' Amounts and counts are shown formatted ("1.234,56"), so two numbers compare by value.
+        If IsNumeric(sX) And IsNumeric(sY) Then
+            returnVal = CDbl(sX).CompareTo(CDbl(sY))
+        Else
+            returnVal = String.Compare(sX, sY)
+        End If
         If order = SortOrder.Descending Then returnVal *= -1
         Return returnVal
     End Function

@@ -62,7 +62,7 @@ Module Main
             ' Tipo carries the check number that GetErrorePreStampe turns into a message.
             Call Attesa("Controllo di congruenza " & sTipoControllo)
             sSQL = "SELECT tabella.* from ("
-            sSQL &= " SELECT ID_Compenso, trim(Cognome) + ' ' + trim(Nome) as Nominativo, WCOMP.Riga, " & "  '" & sTipoControllo & "' as Tipo, "
+            sSQL &= " SELECT ID_Compenso AS ID_Retribuzione, trim(Cognome) + ' ' + trim(Nome) as Nominativo, WCOMP.Riga, " & "  '" & sTipoControllo & "' as Tipo, "
             sSQL &= " DIPENDENTI.MatricolaAz, '' as Nota "
             sSQL &= " from WCOMP, dipendenti "
             sSQL &= " where WCOMP.id_dipendente = dipendenti.id_dipendente "
@@ -92,7 +92,7 @@ Module Main
             sSQL &= "SELECT WCOMP.id_Compenso AS ID_Retribuzione, Trim(DIPENDENTI.Cognome) & ' ' & Trim(DIPENDENTI.Nome) AS Nominativo, WCOMP.Riga AS Riga, '" & sTipoControllo & "' AS Tipo, "
             sSQL &= "DIPENDENTI.MatricolaAz, '' as Nota "
             sSQL &= "FROM (WCOMP INNER JOIN DIPENDENTI ON WCOMP.id_Dipendente = DIPENDENTI.id_Dipendente) INNER JOIN WMESII ON WCOMP.id_Compenso = WMESII.id_Compenso "
-            sSQL &= "WHERE(WCOMP.ID_Periodo = " & rifIDPeriodo & "And CLng(((WMESII.Anno_inf * 100) + WMESII.Mese_inf)) < 201911)"
+            sSQL &= "WHERE(WCOMP.ID_Periodo = " & rifIDPeriodo & " And CLng(((WMESII.Anno_inf * 100) + WMESII.Mese_inf)) < 201911)"
             sSQL &= ") tabella order by Nominativo "
             Call Query_Select(sSQL, rifCodAzienda, objdt)
 
@@ -243,7 +243,7 @@ Module Main
             sTipoControllo = 9
             Call Attesa("Controllo di congruenza " & sTipoControllo)
             sSQL = "SELECT tabella.* from ("
-            sSQL &= "SELECT Trim(DIPENDENTI.Cognome) & ' ' & Trim(DIPENDENTI.Nome) AS Nominativo, '78' AS Tipo, 0 as Riga, DIPENDENTI.MatricolaAz, '' AS Nota, "
+            sSQL &= "SELECT Trim(DIPENDENTI.Cognome) & ' ' & Trim(DIPENDENTI.Nome) AS Nominativo, '" & sTipoControllo & "' AS Tipo, 0 as Riga, DIPENDENTI.MatricolaAz, '' AS Nota, "
             sSQL &= "EVENTI_GS.TipoImpiego, EVENTI_GS.Data_fine_c "
             sSQL &= "FROM EVENTI_GS INNER JOIN DIPENDENTI ON EVENTI_GS.Id_Dipendente = DIPENDENTI.id_Dipendente "
             ' Fixed-term events without a Data_fine_c are listed. The earlier update rewrites null

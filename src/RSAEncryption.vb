@@ -115,10 +115,11 @@ Public Class RSAEncryption
             Dim publicKey As System.Security.Cryptography.X509Certificates.X509Certificate
             Dim cert As X509Certificate2
             Dim arPublicKey As Byte()
-            ' Only these two values, compared case-insensitively, set xPublicKey.
-            If UCase(sFileType) = "GARLERIA" Then
+            ' Each key has two names, compared case-insensitively: the fund's and the one the
+            ' export files carry (INPGI, CASAGIT). Any other value leaves xPublicKey empty.
+            If UCase(sFileType) = "GARLERIA" Or UCase(sFileType) = "INPGI" Then
                 xPublicKey = GETChiavePubblicaGarleria()
-            ElseIf UCase(sFileType) = "ZALROVO" Then
+            ElseIf UCase(sFileType) = "ZALROVO" Or UCase(sFileType) = "CASAGIT" Then
                 'legge il certificato
                 publicKey = New X509Certificates.X509Certificate(Encoding.UTF8.GetBytes(GETChiavePubblicaZalrovo()))
                 'recupera la chiave pubblica
@@ -632,6 +633,94 @@ Public Class RSAEncryption
         Catch ex As Exception
             Throw ex
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Puts sRiga, cut or padded with spaces to iLung characters, in front of the text file as its
+    ''' first line.
+    ''' </summary>
+    Public Sub AggiungiPrimaRiga(ByVal sFile As String, ByVal sRiga As String, ByVal iLung As Integer)
+        Try
+            Dim sTesto As String = File.ReadAllText(sFile)
+            File.WriteAllText(sFile, Left(sRiga & Space(iLung), iLung) & Environment.NewLine & sTesto)
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes the first line off the file: the other lines go unchanged into &lt;file&gt;_copy with the
+    ''' same extension, whose path comes back in sNewFileName, and the first line, padded to iLung,
+    ''' is returned. With bMD5 the line ends with the MD5 of the remaining text.
+    ''' </summary>
+    Public Function EstraiPrimaRiga(ByVal sFile As String, ByVal iLung As Integer, ByVal bMD5 As Boolean, ByRef sNewFileName As String) As String
+        Try
+            Dim sTesto As String = File.ReadAllText(sFile)
+            Dim iFineRiga As Integer = sTesto.IndexOf(vbLf)
+            Dim sPrimaRiga As String
+            If iFineRiga < 0 Then
+                sPrimaRiga = sTesto
+                sTesto = ""
+            Else
+                sPrimaRiga = sTesto.Substring(0, iFineRiga).TrimEnd(CChar(vbCr))
+                sTesto = sTesto.Substring(iFineRiga + 1)
+            End If
+
+            sNewFileName = NomeFileCopia(sFile)
+            File.WriteAllText(sNewFileName, sTesto)
+
+            sPrimaRiga = Left(sPrimaRiga & Space(iLung), iLung)
+            If bMD5 Then sPrimaRiga = Left(sPrimaRiga, iLung - 32) & MD5CalcString(sTesto)
+            Return sPrimaRiga
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' For the CASAGIT file, which has no header line of its own: copies the file whole into
+    ''' &lt;file&gt;_copy (path in sNewFileName) and returns the header, iLung characters with the CGIT1
+    ''' record type in columns 16-20, company and period. With bMD5, sMD5 is the MD5 of the text of
+    ''' the file and ends the header.
+    ''' </summary>
+    Public Function CreaPrimaRigaCasagit(ByVal sFile As String, ByVal iLung As Integer, ByVal bMD5 As Boolean, ByRef sNewFileName As String, ByRef sMD5 As String) As String
+        Try
+            Dim sTesto As String = File.ReadAllText(sFile)
+            Dim sPrimaRiga As String
+
+            sNewFileName = NomeFileCopia(sFile)
+            File.WriteAllText(sNewFileName, sTesto)
+
+            sPrimaRiga = Space(15) & "CGIT1" & rifCodAzienda & rifUltimoAnno & zPad(rifUltimoMese, 2)
+            sPrimaRiga = Left(sPrimaRiga & Space(iLung), iLung)
+            sMD5 = ""
+            If bMD5 Then
+                sMD5 = MD5CalcString(sTesto)
+                sPrimaRiga = Left(sPrimaRiga, iLung - 32) & sMD5
+            End If
+            Return sPrimaRiga
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Encrypts the bytes of the file with the public key named by sFileType, in blocks (see
+    ''' EncryptBinary); the Base64 text comes back as a StringBuilder, the raw blocks in arrCifrati.
+    ''' </summary>
+    Public Function CriptaFileBinario(ByVal sFile As String, ByVal iBits As Integer, ByVal sFileType As String, ByVal bBase64 As Boolean, ByRef arrCifrati As Byte()) As System.Text.StringBuilder
+        Try
+            Return New StringBuilder(EncryptBinary(File.ReadAllBytes(sFile), sFileType, iBits, bBase64, arrCifrati))
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+    ' "C:\Out\DittaINPGI.DMI" gives "C:\Out\DittaINPGI_copy.DMI".
+    Private Function NomeFileCopia(ByVal sFile As String) As String
+        Dim iPunto As Integer = sFile.LastIndexOf(".")
+        If iPunto <= sFile.LastIndexOf("\") Then Return sFile & "_copy"
+        Return sFile.Substring(0, iPunto) & "_copy" & sFile.Substring(iPunto)
     End Function
 
 End Class

@@ -285,6 +285,7 @@ Partial Public Class frmStampe
         ElseIf iCategoriaStampa = 9 Then
             TabellaEventi()
         ElseIf iCategoriaStampa = 10 Then
+            TabellaStatusEventi()
         ElseIf iCategoriaStampa = 11 Then
             TabellaStatus()
         ElseIf iCategoriaStampa = 12 Then

@@ -288,6 +288,74 @@ Partial Public Class frmStampe
     End Sub
 
     ''' <summary>
+    ''' Builds the preview of the link between status and events (TAB_STAT2EVEN): for each status,
+    ''' ordered by description, the events that may be declared with it.
+    ''' </summary>
+    Private Sub TabellaStatusEventi()
+        Try
+            Dim k As Integer
+            Dim dtLegami As DataTable
+            Dim sSQL As String
+            Dim sStatusPrec As String = ""
+            Dim strBuilder As New StringBuilder
+            strBuilder.Append("<html><title>DASM - Legame Status/Eventi</title><table style='width: 100%; text-align: center' cellpadding='2'>")
+            strBuilder.Append(GetIntestazioneStampeINPGI)
+
+            strBuilder.Append("<tr><td><br /></td></tr>")
+            strBuilder.Append("<tr><td><br /></td></tr>")
+
+            strBuilder.Append("<tr>")
+            strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>Dettaglio Legame Status/Eventi</b>")
+            strBuilder.Append("<tr>")
+            strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>")
+            strBuilder.Append("<table border='1' style='width: 100%;'>")
+            strBuilder.Append("<tr>")
+            strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'><b>Status</b></td>")
+            strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>Descrizione status</b></td>")
+            strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'><b>Evento</b></td>")
+            strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>Descrizione evento</b></td>")
+            strBuilder.Append("</tr>")
+
+            dtLegami = New DataTable
+            sSQL = "SELECT TAB_STAT2EVEN.Cod_status, Tab_Status.Descrizione, TAB_STAT2EVEN.Cod_evento, TAB_EVENTI.Des_evento "
+            sSQL &= " FROM (TAB_STAT2EVEN LEFT JOIN Tab_Status ON TAB_STAT2EVEN.Cod_status = Tab_Status.Codice) "
+            sSQL &= " LEFT JOIN TAB_EVENTI ON TAB_STAT2EVEN.Cod_evento = TAB_EVENTI.Cod_evento "
+            sSQL &= " Order by Tab_Status.Descrizione, TAB_STAT2EVEN.Cod_status, TAB_EVENTI.Des_evento"
+            Call ManageDB.Query_Select(sSQL, rifCodAzienda, dtLegami)
+
+            For k = 0 To dtLegami.Rows.Count - 1
+                strBuilder.Append("<tr>")
+                With dtLegami.Rows(k)
+                    ' The status is written on the first of its rows only, so its events read as a
+                    ' group under it.
+                    If RTrim(.Item("Cod_status")) <> sStatusPrec Then
+                        sStatusPrec = RTrim(.Item("Cod_status"))
+                        strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'><b>" & sStatusPrec & "</b></td>")
+                        strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>" & .Item("Descrizione").ToString & "</b></td>")
+                    Else
+                        strBuilder.Append("<td>&nbsp;</td><td>&nbsp;</td>")
+                    End If
+                    strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'>" & RTrim(.Item("Cod_evento")) & "</td>")
+                    strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>" & .Item("Des_evento").ToString & "</td>")
+                End With
+                strBuilder.Append("</tr>")
+            Next
+
+            strBuilder.Append("</table>")
+            strBuilder.Append("</td>")
+            strBuilder.Append("</tr>")
+
+            strBuilder.Append("</table></html>")
+
+            WBAnteprima.DocumentText = strBuilder.ToString()
+            WBAnteprima.Show()
+        Catch ex As Exception
+            Call RegistraErrore(rifCodAzienda, Me.Name, "TabellaStatusEventi", Err.Number, Err.Description)
+            MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Dasm.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Builds the preview of job qualifications for the contract that getCodContratto returns for
     ''' the last month and year. The heading and the query both depend on that contract code.
     ''' </summary>

@@ -8,6 +8,8 @@ Partial Public Class frmTotaliStampe
         Try
             Attesa("Preparazione conteggi totali")
 
+            objErroriPreStampe = ControlliPreStampe(rifIDPeriodo)
+
             ' APERTURA SCHERMO DI 'CONTROLLO RISULTATI STAMPE' SE CI SONO ERRORI 
             If objErroriPreStampe.Rows.Count > 0 Then
                 MessageBox.Show("Sono state riscontrate alcune anomalie" & vbLf & "L'esportazione non sarà consentita.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Stop)
