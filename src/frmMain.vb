@@ -14,18 +14,6 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        MostraAzienda()
-    End Sub
-
-    ''' <summary>
-    ''' The name can change in frmDatiAzienda, so the labels are refreshed each time the screen
-    ''' comes back.
-    ''' </summary>
-    Private Sub frmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        MostraAzienda()
-    End Sub
-
-    Private Sub MostraAzienda()
         lblAzienda.Text = Trim(rifRagSocAzienda) & "  [" & rifCodAzienda & "]"
         lblPeriodo.Text = "Periodo di denuncia: " & (rifUltimoMese & "").PadLeft(2, "0"c) & "/" & rifUltimoAnno
     End Sub
