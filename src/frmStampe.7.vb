@@ -57,7 +57,7 @@ Partial Public Class frmStampe
 
             strSQL = "SELECT DISTINCTROW DIPENDENTI.id_Dipendente, WRDip.Periodo, WRDip.Compenso, WRDip.Imponibile, WRDip.Assicurato as flAssicurato, WRDip.StringaMesi, "
             strSQL = strSQL & " WRDip.vALASS_D+WRDip.vALNAS_D AS AliG, WRDip.vALASS_A+WRDip.vALNAS_A AS AliA, WRDip.vALAGG_D AS AliAggG, WRDip.vALAGG_A AS AliAggA, "
-            strSQL = strSQL & " (select Des_Qualifica from TabWQUAL where TabWQUAL.cod_qualifica=1) as Qualifica, WRDip.Nominativo, WRDip.Cod_fiscale, WRDip.Riga, WRDip.m_Infortuni, WRDip.c_Infortuni, WRDip.idCompenso "
+            strSQL = strSQL & " (select Des_Qualifica from TabWQUAL where TabWQUAL.cod_qualifica=WRDip.Cod_qualifica) as Qualifica, WRDip.Nominativo, WRDip.Cod_fiscale, WRDip.Riga, WRDip.m_Infortuni, WRDip.c_Infortuni, WRDip.idCompenso "
             strSQL = strSQL & " FROM (WRDip INNER JOIN DIPENDENTI ON WRDip.Cod_fiscale = DIPENDENTI.Cod_fiscale) INNER JOIN WCOMP ON DIPENDENTI.id_Dipendente = WCOMP.id_Dipendente "
 
             ' "TOTALI" in any case selects every period; otherwise single quotes are doubled so

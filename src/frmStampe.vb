@@ -336,7 +336,8 @@ Partial Public Class frmStampe
     End Sub
 
     Private Sub cmdChiudi_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdChiudi.Click
-        Me.Dispose()
+        ' Closed before it is disposed, so that the window that opened it is enabled again.
         Me.Close()
+        Me.Dispose()
     End Sub
 End Class

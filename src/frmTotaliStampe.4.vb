@@ -295,8 +295,9 @@ Partial Public Class frmTotaliStampe
     End Sub
 
 	Private Sub cmdUscita_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUscita.Click
-		Me.Dispose()
+		' Closed before it is disposed, so that the window that opened it is enabled again.
 		Me.Close()
+		Me.Dispose()
 	End Sub
 		
     Private Sub cmdAltriContributi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -86,6 +86,7 @@ Namespace Global.System.Windows.Forms
             Dim frmAnteprima As New Form
             Dim pnlFogli As New FlowLayoutPanel
             Dim cmdStampaFogli As New Button
+            frmAnteprima.Name = "AnteprimaDiStampa"
             frmAnteprima.Text = "Anteprima di stampa"
             frmAnteprima.Size = New Size(900, 720)
             frmAnteprima.StartPosition = FormStartPosition.CenterParent
