@@ -333,7 +333,7 @@ Partial Public Class frmStampe
                         strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'><b>" & sStatusPrec & "</b></td>")
                         strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>" & .Item("Descrizione").ToString & "</b></td>")
                     Else
-                        strBuilder.Append("<td>&nbsp;</td><td>&nbsp;</td>")
+                        strBuilder.Append("<td style='font-family: Arial; font-size: 12'>&nbsp;</td><td style='font-family: Arial; font-size: 12'>&nbsp;</td>")
                     End If
                     strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'>" & RTrim(.Item("Cod_evento")) & "</td>")
                     strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>" & .Item("Des_evento").ToString & "</td>")

@@ -85,7 +85,7 @@ Namespace Global.System.Windows.Forms
             If bDaDisegnare OrElse picPagina.Image Is Nothing Then DisegnaPagina()
             Dim frmAnteprima As New Form
             Dim pnlFogli As New FlowLayoutPanel
-            Dim cmdStampaFogli As New Button
+            Dim barra As New ToolStrip
             frmAnteprima.Name = "AnteprimaDiStampa"
             frmAnteprima.Text = "Anteprima di stampa"
             frmAnteprima.Size = New Size(900, 720)
@@ -95,9 +95,8 @@ Namespace Global.System.Windows.Forms
             pnlFogli.FlowDirection = FlowDirection.TopDown
             pnlFogli.WrapContents = False
             pnlFogli.BackColor = Color.Gray
-            cmdStampaFogli.Text = "Stampa"
-            cmdStampaFogli.Dock = DockStyle.Top
-            AddHandler cmdStampaFogli.Click, AddressOf cmdStampaFogli_Click
+            barra.Items.Add("Stampa", Nothing, AddressOf cmdStampaFogli_Click)
+            barra.Items.Add("Chiudi", Nothing, Sub() frmAnteprima.Close())
             ' One A4 sheet in hundredths of an inch with one-inch margins, the units of PrintDocument.
             iPixelStampati = 0
             Dim bAltriFogli As Boolean = picPagina.Image IsNot Nothing
@@ -110,7 +109,7 @@ Namespace Global.System.Windows.Forms
                 pnlFogli.Controls.Add(New PictureBox With {.Image = bmpFoglio, .Size = bmpFoglio.Size, .Margin = New Padding(20)})
             End While
             frmAnteprima.Controls.Add(pnlFogli)
-            frmAnteprima.Controls.Add(cmdStampaFogli)
+            frmAnteprima.Controls.Add(barra)
             frmAnteprima.ShowDialog(FindForm())
             frmAnteprima.Dispose()
         End Sub

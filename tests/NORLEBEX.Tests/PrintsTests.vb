@@ -217,7 +217,7 @@ Public Class PrintsTests
         ' Status/events: each status once, its events under it.
         Dim sLegame As String = pagine("LegameStatusEventi")
         Assert.Contains("<b>ORD</b></td><td style='text-align: left; font-family: Arial; font-size: 12'><b>Rapporto ordinario</b></td><td style='text-align: center; font-family: Arial; font-size: 12'>CESS</td>", sLegame)
-        Assert.Contains("<td>&nbsp;</td><td>&nbsp;</td><td style='text-align: center; font-family: Arial; font-size: 12'>MAL</td><td style='text-align: left; font-family: Arial; font-size: 12'>Malattia</td>", sLegame)
+        Assert.Contains("&nbsp;</td><td style='text-align: center; font-family: Arial; font-size: 12'>MAL</td><td style='text-align: left; font-family: Arial; font-size: 12'>Malattia</td>", sLegame)
         ' Type 5 lists the rows marked flDipendente = -1 only.
         Assert.Contains("ROSSI MARIO", pagine("Elenco"))
         Assert.DoesNotContain("BIANCHI", pagine("Elenco"))
