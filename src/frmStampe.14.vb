@@ -269,11 +269,12 @@ Partial Public Class frmStampe
             End If
 
         ElseIf iCategoriaStampa = 4 Then
-            ' These two reports set their own rifTitoloStampa before building. The other reports
-            ' leave it unchanged.
+            ' These reports set their own rifTitoloStampa (the name proposed for the PDF) before
+            ' building. The other reports leave it unchanged.
             rifTitoloStampa = "AnomalieDipendenti"
             AnomalieRetributive()
         ElseIf iCategoriaStampa = 5 Then
+            rifTitoloStampa = "ElencoDipendenti"
             ElencoDipendenti()
         ElseIf iCategoriaStampa = 6 Then
             ContributoAggiuntivo()

@@ -201,7 +201,6 @@ Public Class PrintsTests
                 voce.PerformClick()
             Next
             ' Stampa Elenco of the collaborator card (type 5).
-            Main.rifTitoloStampa = "Elenco"
             GetType(frmAnagraficaDipendente).GetMethod("cmdStampa_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
                 NORLEBEX.My.MyProject.Forms.frmAnagraficaDipendente, {Nothing, EventArgs.Empty})
             Assert.Empty(box.Texts)
@@ -219,8 +218,8 @@ Public Class PrintsTests
         Assert.Contains("<b>ORD</b></td><td style='text-align: left; font-family: Arial; font-size: 12'><b>Rapporto ordinario</b></td><td style='text-align: center; font-family: Arial; font-size: 12'>CESS</td>", sLegame)
         Assert.Contains("&nbsp;</td><td style='text-align: center; font-family: Arial; font-size: 12'>MAL</td><td style='text-align: left; font-family: Arial; font-size: 12'>Malattia</td>", sLegame)
         ' Type 5 lists the rows marked flDipendente = -1 only.
-        Assert.Contains("ROSSI MARIO", pagine("Elenco"))
-        Assert.DoesNotContain("BIANCHI", pagine("Elenco"))
+        Assert.Contains("ROSSI MARIO", pagine("ElencoDipendenti"))
+        Assert.DoesNotContain("BIANCHI", pagine("ElencoDipendenti"))
     End Sub
 
 End Class
