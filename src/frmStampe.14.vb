@@ -269,11 +269,12 @@ Partial Public Class frmStampe
             End If
 
         ElseIf iCategoriaStampa = 4 Then
-            ' These two reports set their own rifTitoloStampa before building. The other reports
-            ' leave it unchanged.
+            ' These reports set their own rifTitoloStampa (the name proposed for the PDF) before
+            ' building. The other reports leave it unchanged.
             rifTitoloStampa = "AnomalieDipendenti"
             AnomalieRetributive()
         ElseIf iCategoriaStampa = 5 Then
+            rifTitoloStampa = "ElencoDipendenti"
             ElencoDipendenti()
         ElseIf iCategoriaStampa = 6 Then
             ContributoAggiuntivo()
@@ -285,6 +286,7 @@ Partial Public Class frmStampe
         ElseIf iCategoriaStampa = 9 Then
             TabellaEventi()
         ElseIf iCategoriaStampa = 10 Then
+            TabellaStatusEventi()
         ElseIf iCategoriaStampa = 11 Then
             TabellaStatus()
         ElseIf iCategoriaStampa = 12 Then
