@@ -25,10 +25,15 @@ Public Module TestEnv
     End Property
 
     ''' <summary>
-    ''' Lays IniDasm.xml (five nodes, LocazioneDB empty), DB\ holding only a fresh registry, a fresh
+    ''' Closes the main window, lays IniDasm.xml (five nodes, LocazioneDB empty), DB\ holding only a fresh registry, a fresh
     ''' Template\dbNORLEBEXBase.mdb, and clears the rif* globals of Main.
     ''' </summary>
     Public Sub Reset()
+        ' A main window left open by another test is closed, so that the next Show starts it afresh.
+        Using box As New MessageBoxAnswers()
+            NORLEBEX.My.MyProject.Forms.frmMDI.Close()
+            NORLEBEX.My.MyProject.Forms.frmMDI.Dispose()
+        End Using
         If templateBase Is Nothing Then
             ' The build output folder, where the build laid the template and the empty registry.
             Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(Generic).Assembly.CodeBase).LocalPath)
