@@ -26,8 +26,6 @@ Public Class UtilitiesTests
         Assert.True(proxy IsNot Nothing AndAlso New Uri(proxy).Host = "127.0.0.1", "http_proxy deve puntare al sostituto del servizio su 127.0.0.1")
         Dim servizio As Process = AvviaSostituto("UltimaVersioneDASM.exe", sUltimaVersione & " " & New Uri(proxy).Port)
         Try
-            ' A main window left open by another test is closed, so that Show starts it afresh.
-            NORLEBEX.My.MyProject.Forms.frmMDI.Close()
             Using box As New MessageBoxAnswers()
                 NORLEBEX.My.MyProject.Forms.frmMDI.Show()
                 NORLEBEX.My.MyProject.Forms.frmMDI.Close()
