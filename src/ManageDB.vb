@@ -62,7 +62,7 @@ Public Class ManageDB
         End Try
     End Function
 
-    Public Shared Function CopyData(ByVal objDestConnection As OleDbConnection, ByVal objSourceConnection As OleDbConnection, ByVal selectSource As String, ByVal selectDestination As String)
+    Public Shared Function CopyData(ByVal objDestConnection As OleDbConnection, ByVal objSourceConnection As OleDbConnection, ByVal selectSource As String, ByVal selectDestination As String, ByVal ParamArray valori() As Object)
         Dim myCmd As OleDbCommand
         Dim myData As DataSet
         Dim mySourceDataAdapter As OleDbDataAdapter
@@ -70,6 +70,7 @@ Public Class ManageDB
 
         Try
             myCmd = New OleDbCommand(selectSource, objSourceConnection)
+            AggiungiParametri(myCmd, valori)
             mySourceDataAdapter = New OleDbDataAdapter(myCmd)
             myData = New DataSet()
 
@@ -107,7 +108,7 @@ Public Class ManageDB
     ''' <param name="sPosGarleria">Posizione del database</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function Query_Select(ByVal sSql As String, ByVal sPosGarleria As String, ByRef MyDT As DataTable) As Boolean
+    Public Shared Function Query_Select(ByVal sSql As String, ByVal sPosGarleria As String, ByRef MyDT As DataTable, ByVal ParamArray valori() As Object) As Boolean
         Dim MyComm As New OleDbCommand
         Dim MyDA As New OleDbDataAdapter
 
@@ -131,6 +132,7 @@ Public Class ManageDB
             '===============================
             MyComm.CommandType = CommandType.Text
             MyComm.CommandText = sSql
+            AggiungiParametri(MyComm, valori)
             MyComm.CommandTimeout = 0
             MyComm.Connection = MyConn
             '--------------------------------------------
@@ -208,7 +210,7 @@ Public Class ManageDB
     ''' </summary>
     ''' <param name="sSql">Istruzione Sql</param>
     ''' <remarks></remarks>
-    Public Shared Function Query_Execute(ByVal sSql As String, ByVal sPosGarleria As String, Optional bRegistraErrore As Boolean = True) As Boolean
+    Public Shared Function Query_Execute(ByVal sSql As String, ByVal sPosGarleria As String, Optional bRegistraErrore As Boolean = True, Optional ByVal valori() As Object = Nothing) As Boolean
         Dim MyComm As New OleDbCommand
 
         Try
@@ -227,6 +229,7 @@ Public Class ManageDB
             MyComm.CommandTimeout = 0
             MyComm.CommandType = CommandType.Text
             MyComm.CommandText = sSql
+            AggiungiParametri(MyComm, valori)
             MyComm.Connection = MyConn
             '--------------------------------------------
             For iTentativi = 1 To iMaxTentativi
@@ -265,7 +268,7 @@ Public Class ManageDB
     ''' </summary>
     ''' <param name="sSql">Array di stringhe contenente le query da eseguire</param>
     ''' <remarks></remarks>
-    Public Shared Function Query_Execute_Trans(ByVal sSql() As String, ByVal sPosGarleria As String) As Boolean
+    Public Shared Function Query_Execute_Trans(ByVal sSql() As String, ByVal sPosGarleria As String, Optional ByVal valori()() As Object = Nothing) As Boolean
         Dim Tmp As Int32
         Dim MyTrans As OleDb.OleDbTransaction
         '--------------------------------------------------
@@ -310,6 +313,7 @@ Public Class ManageDB
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
                     MyComm.CommandText = sSQL(Tmp)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
                     MyComm.Connection = MyConn
                     ' OleDb rejects a command on a connection with a pending transaction unless
                     ' that command's Transaction is set.
@@ -457,7 +461,7 @@ Public Class ManageDB
     ''' <param name="objConnection"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function Connection_Select(ByVal sSql As String, ByVal objConnection As System.Data.OleDb.OleDbConnection, ByRef MyDT As DataTable) As Boolean
+    Public Shared Function Connection_Select(ByVal sSql As String, ByVal objConnection As System.Data.OleDb.OleDbConnection, ByRef MyDT As DataTable, ByVal ParamArray valori() As Object) As Boolean
         Dim MyComm As New OleDbCommand
         Dim MyDA As New OleDbDataAdapter
 
@@ -465,6 +469,7 @@ Public Class ManageDB
             '===============================
             MyComm.CommandType = CommandType.Text
             MyComm.CommandText = sSql
+            AggiungiParametri(MyComm, valori)
             MyComm.CommandTimeout = 0
             ' The caller's connection is used as is. Fill opens and closes it if it is closed, and
             ' leaves it open if it was open.
@@ -514,7 +519,7 @@ Public Class ManageDB
     ''' </summary>
     ''' <param name="sSql">Array di stringhe contenente le query da eseguire</param>
     ''' <remarks></remarks>
-    Public Shared Function Connection_Execute_Trans(ByVal sSql() As String, ByVal objConnection As System.Data.OleDb.OleDbConnection) As Boolean
+    Public Shared Function Connection_Execute_Trans(ByVal sSql() As String, ByVal objConnection As System.Data.OleDb.OleDbConnection, Optional ByVal valori()() As Object = Nothing) As Boolean
         Dim MyTrans As OleDb.OleDbTransaction
         Dim Tmp As Int32
         '--------------------------------------------------
@@ -531,6 +536,7 @@ Public Class ManageDB
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
                     MyComm.CommandText = sSQL(Tmp)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
                     MyComm.Connection = objConnection
                     MyComm.Transaction = MyTrans
                     MyComm.ExecuteNonQuery()
@@ -546,4 +552,14 @@ Public Class ManageDB
             Throw ex
         End Try
     End Function
+
+    ''' <summary>
+    ''' Gives the "?" markers of the statement their values, in order. Nothing gives none.
+    ''' </summary>
+    Private Shared Sub AggiungiParametri(ByVal MyComm As OleDbCommand, ByVal valori() As Object)
+        If valori Is Nothing Then Exit Sub
+        For Each valore As Object In valori
+            MyComm.Parameters.AddWithValue("?", valore)
+        Next
+    End Sub
 End Class

@@ -11,6 +11,7 @@ Namespace Global.System.Data.OleDb
         Public Property CommandTimeout As Integer = 30
         Public Property Connection As OleDbConnection
         Public Property Transaction As OleDbTransaction
+        Public ReadOnly Property Parameters As New OleDbParameterCollection
         ' Columns of the source row whose values fill the "?" markers (set by OleDbCommandBuilder).
         Friend SourceColumns As List(Of String)
         ' Names given with AS in the select list of the last translated statement.
@@ -44,6 +45,9 @@ Namespace Global.System.Data.OleDb
             Dim cmd As New SqliteCommand(JetSql.Traduci(CommandText, Connection, lAlias), Connection.Sqlite)
             If Transaction IsNot Nothing Then cmd.Transaction = Transaction.Sqlite
             cmd.CommandTimeout = CommandTimeout
+            For Each p As OleDbParameter In Parameters
+                cmd.Parameters.Add(New SqliteParameter() With {.Value = p.Value})
+            Next
             If SourceColumns IsNot Nothing AndAlso row IsNot Nothing Then
                 For Each sCol As String In SourceColumns
                     cmd.Parameters.Add(New SqliteParameter() With {.Value = row(sCol)})
