@@ -116,23 +116,23 @@ Public Class frmPeriodo
 
             Dim sSQL(2) As String
             sSQL(0) = "INSERT INTO STORICO_AZ (Anno_Rif, Mese_Rif, flGP, flGS, Cod_Contribuzione, Cod_Contratto) "
-            sSQL(0) = sSQL(0) & " SELECT " & iAnno & "," & iMese & ", flGP, flGS, Cod_Contribuzione, Cod_Contratto "
-            sSQL(0) = sSQL(0) & " FROM STORICO_AZ WHERE ID_Periodo = " & lIDUltimo
+            sSQL(0) = sSQL(0) & " SELECT ?, ?, flGP, flGS, Cod_Contribuzione, Cod_Contratto "
+            sSQL(0) = sSQL(0) & " FROM STORICO_AZ WHERE ID_Periodo = ?"
 
             ' The new ID_Periodo is found by the new row's year and month. A carried collaborator
             ' is active but neither new nor modified in the new period.
             sSQL(1) = "INSERT INTO STORICO_DIP (id_dipendente, ID_Periodo, Attivo, Nuovo, Modificato, flCoCoCo) "
             sSQL(1) = sSQL(1) & " SELECT STORICO_DIP.id_dipendente, STORICO_AZ.ID_Periodo, -1, 0, 0, STORICO_DIP.flCoCoCo "
             sSQL(1) = sSQL(1) & " FROM STORICO_DIP, STORICO_AZ "
-            sSQL(1) = sSQL(1) & " WHERE STORICO_DIP.ID_Periodo = " & lIDUltimo & " AND STORICO_DIP.Attivo = -1 "
-            sSQL(1) = sSQL(1) & " AND STORICO_AZ.Anno_Rif = " & iAnno & " AND STORICO_AZ.Mese_Rif = " & iMese
+            sSQL(1) = sSQL(1) & " WHERE STORICO_DIP.ID_Periodo = ? AND STORICO_DIP.Attivo = -1 "
+            sSQL(1) = sSQL(1) & " AND STORICO_AZ.Anno_Rif = ? AND STORICO_AZ.Mese_Rif = ?"
 
             sSQL(2) = "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) "
-            sSQL(2) = sSQL(2) & " SELECT STORICO_DIP.id_dipendente, STORICO_DIP.ID_Periodo, 1, " & iAnno & "," & iMese & ", 1, 0, 0 "
+            sSQL(2) = sSQL(2) & " SELECT STORICO_DIP.id_dipendente, STORICO_DIP.ID_Periodo, 1, ?, ?, 1, 0, 0 "
             sSQL(2) = sSQL(2) & " FROM STORICO_DIP INNER JOIN STORICO_AZ ON STORICO_DIP.ID_Periodo = STORICO_AZ.ID_Periodo "
-            sSQL(2) = sSQL(2) & " WHERE STORICO_AZ.Anno_Rif = " & iAnno & " AND STORICO_AZ.Mese_Rif = " & iMese
+            sSQL(2) = sSQL(2) & " WHERE STORICO_AZ.Anno_Rif = ? AND STORICO_AZ.Mese_Rif = ?"
 
-            Call Query_Execute_Trans(sSQL, rifCodAzienda)
+            Call Query_Execute_Trans(sSQL, rifCodAzienda, {New Object() {iAnno, iMese, lIDUltimo}, New Object() {lIDUltimo, iAnno, iMese}, New Object() {iAnno, iMese, iAnno, iMese}})
 
             LoadPeriodi()
             ApriPeriodo(0)

@@ -27,7 +27,7 @@ Public Class frmQuadriRedazionali
 
             sSQL = "SELECT DIPENDENTI.id_Dipendente, DIPENDENTI.Cognome, DIPENDENTI.Nome, STORICO_DIP.Attivo "
             sSQL = sSQL & " FROM DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente "
-            sSQL = sSQL & " WHERE STORICO_DIP.ID_Periodo = " & rifIDPeriodo
+            sSQL = sSQL & " WHERE STORICO_DIP.ID_Periodo = ?"
             If chkSoloAttivi.Checked Then
                 sSQL = sSQL & " AND STORICO_DIP.Attivo = -1 "
             End If
@@ -35,7 +35,7 @@ Public Class frmQuadriRedazionali
                 sSQL = sSQL & " AND STORICO_DIP.flCoCoCo = -1 "
             End If
             sSQL = sSQL & " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome"
-            Call Query_Select(sSQL, rifCodAzienda, tDip)
+            Call Query_Select(sSQL, rifCodAzienda, tDip, rifIDPeriodo)
 
             tvwParasubordinati.BeginUpdate()
             tvwParasubordinati.Nodes.Clear()
