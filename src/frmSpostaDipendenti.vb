@@ -13,8 +13,8 @@ Public Class frmSpostaDipendenti
             Me.Text = "Passaggio ad altra Azienda - periodo " & rifUltimoMese.PadLeft(2, "0"c) & "/" & rifUltimoAnno
 
             dtAziende = New DataTable
-            sSQL = "SELECT * FROM AZIENDE WHERE NOT (CodAzienda = '" & Apice(rifCodAzienda) & "' AND tipoRAI = '" & Apice(rifTipoRAI) & "') ORDER BY RagioneSociale"
-            Query_Select(sSQL, "", dtAziende)
+            sSQL = "SELECT * FROM AZIENDE WHERE NOT (CodAzienda = ? AND tipoRAI = ?) ORDER BY RagioneSociale"
+            Query_Select(sSQL, "", dtAziende, rifCodAzienda, rifTipoRAI)
             cbbAziende.Items.Clear()
             For Each dr As DataRow In dtAziende.Rows
                 cbbAziende.Items.Add("[" & dr("CodAzienda") & "] " & dr("RagioneSociale"))
@@ -44,8 +44,8 @@ Public Class frmSpostaDipendenti
 
         sSQL = "SELECT DIPENDENTI.id_Dipendente, DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.Cod_fiscale "
         sSQL &= "FROM DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente "
-        sSQL &= "WHERE STORICO_DIP.ID_Periodo = " & rifIDPeriodo & " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome"
-        Query_Select(sSQL, rifCodAzienda, dt)
+        sSQL &= "WHERE STORICO_DIP.ID_Periodo = ? ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome"
+        Query_Select(sSQL, rifCodAzienda, dt, rifIDPeriodo)
         For Each dr As DataRow In dt.Rows
             lstDipendenti.Items.Add(New ListViewItem(New String() {Trim(dr("Cognome")) & " " & Trim(dr("Nome")), dr("Cod_fiscale") & "", dr("id_Dipendente").ToString}))
         Next
@@ -89,7 +89,7 @@ Public Class frmSpostaDipendenti
 
             ' I dati passano nello stesso mese dell'Azienda di destinazione.
             dt = New DataTable
-            Connection_Select("SELECT ID_Periodo FROM STORICO_AZ WHERE Anno_Rif = " & rifUltimoAnno & " AND Mese_Rif = " & CInt(rifUltimoMese), connDestinazione, dt)
+            Connection_Select("SELECT ID_Periodo FROM STORICO_AZ WHERE Anno_Rif = ? AND Mese_Rif = ?", connDestinazione, dt, CInt(rifUltimoAnno), CInt(rifUltimoMese))
             If dt.Rows.Count = 0 Then
                 MessageBox.Show("L'Azienda di destinazione non ha il periodo " & rifUltimoMese.PadLeft(2, "0"c) & "/" & rifUltimoAnno & "." & vbCrLf & "Impossibile effettuare il trasferimento", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -133,50 +133,54 @@ Public Class frmSpostaDipendenti
         Dim lIdDest As Long
         Dim sCampi As String
         Dim sDel(5) As String
+        Dim vDel(5)() As Object
 
-        sSQL = "SELECT id_Dipendente FROM DIPENDENTI WHERE Cod_fiscale = '" & Apice(sCodFiscale) & "'"
-        Connection_Select(sSQL, connDestinazione, dt)
+        sSQL = "SELECT id_Dipendente FROM DIPENDENTI WHERE Cod_fiscale = ?"
+        Connection_Select(sSQL, connDestinazione, dt, sCodFiscale)
         If dt.Rows.Count > 0 Then
             lIdDest = dt.Rows(0)("id_Dipendente")
             dt = New DataTable
-            Connection_Select("SELECT id_Dipendente FROM STORICO_DIP WHERE id_Dipendente = " & lIdDest & " AND ID_Periodo = " & lPeriodoDest, connDestinazione, dt)
+            Connection_Select("SELECT id_Dipendente FROM STORICO_DIP WHERE id_Dipendente = ? AND ID_Periodo = ?", connDestinazione, dt, lIdDest, lPeriodoDest)
             If dt.Rows.Count > 0 Then Return False
         Else
             sCampi = AltriCampi("DIPENDENTI", connSorgente, "id_Dipendente")
-            CopyData(connDestinazione, connSorgente, "SELECT " & sCampi & " FROM DIPENDENTI WHERE id_Dipendente = " & lIdDip, "SELECT " & sCampi & " FROM DIPENDENTI")
+            CopyData(connDestinazione, connSorgente, "SELECT " & sCampi & " FROM DIPENDENTI WHERE id_Dipendente = ?", "SELECT " & sCampi & " FROM DIPENDENTI", lIdDip)
             dt = New DataTable
-            Connection_Select(sSQL, connDestinazione, dt)
+            Connection_Select(sSQL, connDestinazione, dt, sCodFiscale)
             lIdDest = dt.Rows(0)("id_Dipendente")
         End If
 
         sCampi = AltriCampi("STORICO_DIP", connSorgente, "id_Dipendente", "ID_Periodo")
-        CopyData(connDestinazione, connSorgente, "SELECT " & lIdDest & " AS id_Dipendente, " & lPeriodoDest & " AS ID_Periodo, " & sCampi & " FROM STORICO_DIP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo, "SELECT id_Dipendente, ID_Periodo, " & sCampi & " FROM STORICO_DIP")
+        CopyData(connDestinazione, connSorgente, "SELECT ? AS id_Dipendente, ? AS ID_Periodo, " & sCampi & " FROM STORICO_DIP WHERE id_Dipendente = ? AND ID_Periodo = ?", "SELECT id_Dipendente, ID_Periodo, " & sCampi & " FROM STORICO_DIP", lIdDest, lPeriodoDest, lIdDip, rifIDPeriodo)
 
         Dim dtCompensi As New DataTable
-        Connection_Select("SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo & " ORDER BY Riga", connSorgente, dtCompensi)
+        Connection_Select("SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ? ORDER BY Riga", connSorgente, dtCompensi, lIdDip, rifIDPeriodo)
         sCampi = AltriCampi("WCOMP", connSorgente, "id_Compenso", "id_Dipendente", "ID_Periodo")
         For Each drComp As DataRow In dtCompensi.Rows
-            CopyData(connDestinazione, connSorgente, "SELECT " & lIdDest & " AS id_Dipendente, " & lPeriodoDest & " AS ID_Periodo, " & sCampi & " FROM WCOMP WHERE id_Compenso = " & drComp("id_Compenso"), "SELECT id_Dipendente, ID_Periodo, " & sCampi & " FROM WCOMP")
+            CopyData(connDestinazione, connSorgente, "SELECT ? AS id_Dipendente, ? AS ID_Periodo, " & sCampi & " FROM WCOMP WHERE id_Compenso = ?", "SELECT id_Dipendente, ID_Periodo, " & sCampi & " FROM WCOMP", lIdDest, lPeriodoDest, drComp("id_Compenso"))
             ' Il compenso appena inserito è l'ultimo contatore, come in frmCompensi.
             dt = New DataTable
-            Connection_Select("SELECT MAX(id_Compenso) AS idNuovo FROM WCOMP WHERE id_Dipendente = " & lIdDest & " AND ID_Periodo = " & lPeriodoDest, connDestinazione, dt)
+            Connection_Select("SELECT MAX(id_Compenso) AS idNuovo FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ?", connDestinazione, dt, lIdDest, lPeriodoDest)
             For Each sTabella As String In New String() {"WMESIC", "WMESII", "WCONTR"}
                 Dim sCampiFigli As String = AltriCampi(sTabella, connSorgente, "id_Compenso")
-                CopyData(connDestinazione, connSorgente, "SELECT " & dt.Rows(0)("idNuovo") & " AS id_Compenso, " & sCampiFigli & " FROM " & sTabella & " WHERE id_Compenso = " & drComp("id_Compenso"), "SELECT id_Compenso, " & sCampiFigli & " FROM " & sTabella)
+                CopyData(connDestinazione, connSorgente, "SELECT ? AS id_Compenso, " & sCampiFigli & " FROM " & sTabella & " WHERE id_Compenso = ?", "SELECT id_Compenso, " & sCampiFigli & " FROM " & sTabella, dt.Rows(0)("idNuovo"), drComp("id_Compenso"))
             Next
         Next
 
         sCampi = AltriCampi("EVENTI_GS", connSorgente, "Id_Evento", "Id_Periodo", "Id_Dipendente")
-        CopyData(connDestinazione, connSorgente, "SELECT " & lPeriodoDest & " AS Id_Periodo, " & lIdDest & " AS Id_Dipendente, " & sCampi & " FROM EVENTI_GS WHERE Id_Dipendente = " & lIdDip & " AND Id_Periodo = " & rifIDPeriodo, "SELECT Id_Periodo, Id_Dipendente, " & sCampi & " FROM EVENTI_GS")
+        CopyData(connDestinazione, connSorgente, "SELECT ? AS Id_Periodo, ? AS Id_Dipendente, " & sCampi & " FROM EVENTI_GS WHERE Id_Dipendente = ? AND Id_Periodo = ?", "SELECT Id_Periodo, Id_Dipendente, " & sCampi & " FROM EVENTI_GS", lPeriodoDest, lIdDest, lIdDip, rifIDPeriodo)
 
         ' I figli dei compensi vanno tolti prima dei compensi che li individuano.
-        sDel(0) = "DELETE * FROM WMESIC WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo & ")"
-        sDel(1) = "DELETE * FROM WMESII WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo & ")"
-        sDel(2) = "DELETE * FROM WCONTR WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo & ")"
-        sDel(3) = "DELETE * FROM WCOMP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo
-        sDel(4) = "DELETE * FROM EVENTI_GS WHERE Id_Dipendente = " & lIdDip & " AND Id_Periodo = " & rifIDPeriodo
-        sDel(5) = "DELETE * FROM STORICO_DIP WHERE id_Dipendente = " & lIdDip & " AND ID_Periodo = " & rifIDPeriodo
-        Connection_Execute_Trans(sDel, connSorgente)
+        sDel(0) = "DELETE * FROM WMESIC WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ?)"
+        sDel(1) = "DELETE * FROM WMESII WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ?)"
+        sDel(2) = "DELETE * FROM WCONTR WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ?)"
+        sDel(3) = "DELETE * FROM WCOMP WHERE id_Dipendente = ? AND ID_Periodo = ?"
+        sDel(4) = "DELETE * FROM EVENTI_GS WHERE Id_Dipendente = ? AND Id_Periodo = ?"
+        sDel(5) = "DELETE * FROM STORICO_DIP WHERE id_Dipendente = ? AND ID_Periodo = ?"
+        For i As Integer = 0 To sDel.Length - 1
+            vDel(i) = New Object() {lIdDip, rifIDPeriodo}
+        Next
+        Connection_Execute_Trans(sDel, connSorgente, vDel)
 
         Return True
     End Function
