@@ -559,7 +559,8 @@ Public Class ManageDB
     Private Shared Sub AggiungiParametri(ByVal MyComm As OleDbCommand, ByVal valori() As Object)
         If valori Is Nothing Then Exit Sub
         For Each valore As Object In valori
-            MyComm.Parameters.AddWithValue("?", valore)
+            ' A Jet Long Integer has 32 bits, and Jet takes no 64-bit parameter.
+            MyComm.Parameters.AddWithValue("?", If(TypeOf valore Is Long, CInt(valore), valore))
         Next
     End Sub
 End Class
