@@ -280,16 +280,16 @@ Partial Public Class frmCompensi
             ' DIPENDENTI and WCOMP share id_Dipendente, so it comes back as "DIPENDENTI.id_Dipendente",
             ' the name the save reads.
             strSQL = "SELECT DIPENDENTI.*, WCOMP.* FROM DIPENDENTI INNER JOIN WCOMP ON DIPENDENTI.id_Dipendente = WCOMP.id_Dipendente "
-            strSQL &= " WHERE WCOMP.ID_Periodo=" & rifIDPeriodo & " AND DIPENDENTI.id_Dipendente=" & idDipendente
+            strSQL &= " WHERE WCOMP.ID_Periodo=? AND DIPENDENTI.id_Dipendente=?"
             strSQL &= " ORDER BY WCOMP.Riga"
             objCompensi = New DataTable
-            Query_Select(strSQL, rifCodAzienda, objCompensi)
+            Query_Select(strSQL, rifCodAzienda, objCompensi, rifIDPeriodo, idDipendente)
             If objCompensi.Rows.Count = 0 Then
                 ' An active collaborator always has Riga 1 in the period (frmAnagraficaDipendente
                 ' inserts it): when it is missing it is inserted the same way.
                 Query_Execute("INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) " & _
-                              " VALUES (" & idDipendente & "," & rifIDPeriodo & ",1," & rifUltimoAnno & "," & rifUltimoMese & ",1,0,0)", rifCodAzienda)
-                Query_Select(strSQL, rifCodAzienda, objCompensi)
+                              " VALUES (?,?,1,?,?,1,0,0)", rifCodAzienda, True, {idDipendente, rifIDPeriodo, CInt(rifUltimoAnno), CInt(rifUltimoMese)})
+                Query_Select(strSQL, rifCodAzienda, objCompensi, rifIDPeriodo, idDipendente)
             End If
 
             iRiga = 0
@@ -367,8 +367,8 @@ Partial Public Class frmCompensi
             SelezionaCodice(cbbRegimiPrevidenziali, .Item("Cod_ARP"))
             cbbRegimiPrevidenziali.Enabled = chkAssicurato.Checked
 
-            CaricaPeriodi(lstPeriodiLavorati, "SELECT Mese_Cop, Anno_Cop FROM WMESIC WHERE ID_Compenso=" & .Item("ID_Compenso") & " ORDER BY Anno_Cop, Mese_Cop")
-            CaricaPeriodi(lstPeriodiInfortuni, "SELECT Mese_Inf, Anno_Inf FROM WMESII WHERE ID_Compenso=" & .Item("ID_Compenso") & " ORDER BY Anno_Inf, Mese_Inf")
+            CaricaPeriodi(lstPeriodiLavorati, "SELECT Mese_Cop, Anno_Cop FROM WMESIC WHERE ID_Compenso=? ORDER BY Anno_Cop, Mese_Cop", .Item("ID_Compenso"))
+            CaricaPeriodi(lstPeriodiInfortuni, "SELECT Mese_Inf, Anno_Inf FROM WMESII WHERE ID_Compenso=? ORDER BY Anno_Inf, Mese_Inf", .Item("ID_Compenso"))
             txtNmesi_Inf.Text = IIf(.IsNull("m_Infortuni"), 0, .Item("m_Infortuni"))
         End With
         MostraValoreInfortuni()
@@ -394,9 +394,9 @@ Partial Public Class frmCompensi
         Next
     End Sub
 
-    Private Sub CaricaPeriodi(ByVal lstPeriodi As ListBox, ByVal strSQL As String)
+    Private Sub CaricaPeriodi(ByVal lstPeriodi As ListBox, ByVal strSQL As String, ByVal ParamArray valori() As Object)
         Dim tMesi As New DataTable
-        Query_Select(strSQL, rifCodAzienda, tMesi)
+        Query_Select(strSQL, rifCodAzienda, tMesi, valori)
         lstPeriodi.Items.Clear()
         For Each rMese As DataRow In tMesi.Rows
             lstPeriodi.Items.Add(Microsoft.VisualBasic.Right("00" & rMese.Item(0), 2) & "/" & rMese.Item(1))
@@ -526,6 +526,7 @@ Partial Public Class frmCompensi
 
             For Each rComp As DataRow In tCompensi.Rows
                 Dim arrTransaction() As String
+                Dim arrValori()() As Object
                 Dim iAnno As Integer = rComp.Item("Anno_Comp")
                 Dim iMese As Integer = rComp.Item("Mese_Comp")
                 Dim dImponibile As Decimal = IIf(rComp.IsNull("Imponibile"), 0, rComp.Item("Imponibile"))
@@ -534,39 +535,47 @@ Partial Public Class frmCompensi
                 Dim dTotale, dDip As Decimal
                 Dim tTabella As New DataTable
 
-                Connection_Select("SELECT vMax FROM TabWMax WHERE Anno_rif=" & iAnno, objConn, tTabella)
+                Connection_Select("SELECT vMax FROM TabWMax WHERE Anno_rif=?", objConn, tTabella, iAnno)
                 If tTabella.Rows.Count > 0 Then
                     Dim tPrec As New DataTable
                     Dim strSQL As String
-                    strSQL = "SELECT Sum(Imponibile) AS Totale FROM WCOMP WHERE id_Dipendente=" & rComp.Item("id_Dipendente")
-                    strSQL &= " AND Anno_Comp=" & iAnno & " AND (Mese_Comp<" & iMese & " OR (Mese_Comp=" & iMese
-                    strSQL &= " AND (ID_Periodo<" & rComp.Item("ID_Periodo") & " OR (ID_Periodo=" & rComp.Item("ID_Periodo") & " AND Riga<" & rComp.Item("Riga") & "))))"
-                    Connection_Select(strSQL, objConn, tPrec)
+                    strSQL = "SELECT Sum(Imponibile) AS Totale FROM WCOMP WHERE id_Dipendente=?"
+                    strSQL &= " AND Anno_Comp=? AND (Mese_Comp<? OR (Mese_Comp=?"
+                    strSQL &= " AND (ID_Periodo<? OR (ID_Periodo=? AND Riga<?))))"
+                    Connection_Select(strSQL, objConn, tPrec, rComp.Item("id_Dipendente"), iAnno, iMese, iMese, rComp.Item("ID_Periodo"), rComp.Item("ID_Periodo"), rComp.Item("Riga"))
                     dBase = CDec(tTabella.Rows(0).Item("vMax")) - IIf(tPrec.Rows(0).IsNull("Totale"), 0, tPrec.Rows(0).Item("Totale"))
                     dBase = Math.Max(0D, Math.Min(dImponibile, dBase))
                 End If
 
                 ReDim arrTransaction(0)
-                arrTransaction(0) = "DELETE * FROM WCONTR WHERE ID_Compenso=" & rComp.Item("ID_Compenso")
+                ReDim arrValori(0)
+                arrTransaction(0) = "DELETE * FROM WCONTR WHERE ID_Compenso=?"
+                arrValori(0) = {rComp.Item("ID_Compenso")}
                 If dImponibile > 0 Then
                     tTabella = New DataTable
-                    Connection_Select("SELECT Cod_Aliq FROM TabWAssAli WHERE Cod_Ass='" & IIf(CBool(rComp.Item("flAssicurato")), "S", "N") & "'", objConn, tTabella)
+                    Connection_Select("SELECT Cod_Aliq FROM TabWAssAli WHERE Cod_Ass=?", objConn, tTabella, IIf(CBool(rComp.Item("flAssicurato")), "S", "N"))
                     For Each rCod As DataRow In tTabella.Rows
                         dTotale = Math.Round(dBase * getAliquota(rCod.Item("Cod_Aliq"), iAnno, iMese, objConn) / 100, 2, MidpointRounding.AwayFromZero)
                         dDip = Math.Round(dTotale / 3, 2, MidpointRounding.AwayFromZero)
                         ReDim Preserve arrTransaction(arrTransaction.Length)
-                        arrTransaction(arrTransaction.Length - 1) = "INSERT INTO WCONTR (ID_Compenso, Cod_Aliq, CntDIP, CntAZI) VALUES (" & rComp.Item("ID_Compenso") & ",'" & rCod.Item("Cod_Aliq") & "'," & Generic.Virgola(dDip.ToString()) & "," & Generic.Virgola((dTotale - dDip).ToString()) & ")"
+                        ReDim Preserve arrValori(arrValori.Length)
+                        arrTransaction(arrTransaction.Length - 1) = "INSERT INTO WCONTR (ID_Compenso, Cod_Aliq, CntDIP, CntAZI) VALUES (?,?,?,?)"
+                        arrValori(arrValori.Length - 1) = {rComp.Item("ID_Compenso"), rCod.Item("Cod_Aliq"), CDbl(dDip), CDbl(dTotale - dDip)}
                     Next
                 End If
                 If iMesiInf > 0 Then
                     dTotale = Math.Round(iMesiInf * getAliquota("INFOR", iAnno, iMese, objConn), 2, MidpointRounding.AwayFromZero)
                     ReDim Preserve arrTransaction(arrTransaction.Length)
-                    arrTransaction(arrTransaction.Length - 1) = "INSERT INTO WCONTR (ID_Compenso, Cod_Aliq, CntDIP, CntAZI) VALUES (" & rComp.Item("ID_Compenso") & ",'INFOR',0," & Generic.Virgola(dTotale.ToString()) & ")"
+                    ReDim Preserve arrValori(arrValori.Length)
+                    arrTransaction(arrTransaction.Length - 1) = "INSERT INTO WCONTR (ID_Compenso, Cod_Aliq, CntDIP, CntAZI) VALUES (?,'INFOR',0,?)"
+                    arrValori(arrValori.Length - 1) = {rComp.Item("ID_Compenso"), CDbl(dTotale)}
                 End If
                 ReDim Preserve arrTransaction(arrTransaction.Length)
-                arrTransaction(arrTransaction.Length - 1) = "UPDATE WCOMP SET Modificato=0 WHERE ID_Compenso=" & rComp.Item("ID_Compenso")
+                ReDim Preserve arrValori(arrValori.Length)
+                arrTransaction(arrTransaction.Length - 1) = "UPDATE WCOMP SET Modificato=0 WHERE ID_Compenso=?"
+                arrValori(arrValori.Length - 1) = {rComp.Item("ID_Compenso")}
 
-                Connection_Execute_Trans(arrTransaction, objConn)
+                Connection_Execute_Trans(arrTransaction, objConn, arrValori)
             Next
             Return True
         Catch ex As Exception
@@ -586,12 +595,12 @@ Partial Public Class frmCompensi
     Private Function getAliquota(ByVal sCodAliq As String, ByVal iAnno As Integer, ByVal iMese As Integer, ByVal objConn As System.Data.OleDb.OleDbConnection) As Decimal
         Dim tAliquota As New DataTable
         Dim strSQL As String
-        strSQL = "SELECT V_Aliq FROM TabWVALI WHERE Cod_aliq='" & sCodAliq & "' AND (Anno_Dec*100+Mese_Dec)<=" & (iAnno * 100 + iMese)
+        strSQL = "SELECT V_Aliq FROM TabWVALI WHERE Cod_aliq=? AND (Anno_Dec*100+Mese_Dec)<=?"
         strSQL &= " ORDER BY Anno_Dec DESC, Mese_Dec DESC"
         If objConn Is Nothing Then
-            Query_Select(strSQL, rifCodAzienda, tAliquota)
+            Query_Select(strSQL, rifCodAzienda, tAliquota, sCodAliq, iAnno * 100 + iMese)
         Else
-            Connection_Select(strSQL, objConn, tAliquota)
+            Connection_Select(strSQL, objConn, tAliquota, sCodAliq, iAnno * 100 + iMese)
         End If
         If tAliquota.Rows.Count = 0 Then Return 0
         Return CDec(tAliquota.Rows(0).Item("V_Aliq"))
@@ -680,18 +689,25 @@ Partial Public Class frmCompensi
             End If
 
             Dim arrTransaction(3) As String
+            Dim arrValori(3)() As Object
             Dim i As Integer
             Dim lIDCompenso As Long = objCompensi.Rows(iRiga).Item("ID_Compenso")
 
-            arrTransaction(0) = "DELETE * FROM WCONTR WHERE ID_Compenso=" & lIDCompenso
-            arrTransaction(1) = "DELETE * FROM WMESIC WHERE ID_Compenso=" & lIDCompenso
-            arrTransaction(2) = "DELETE * FROM WMESII WHERE ID_Compenso=" & lIDCompenso
-            arrTransaction(3) = "DELETE * FROM WCOMP WHERE ID_Compenso=" & lIDCompenso
+            arrTransaction(0) = "DELETE * FROM WCONTR WHERE ID_Compenso=?"
+            arrTransaction(1) = "DELETE * FROM WMESIC WHERE ID_Compenso=?"
+            arrTransaction(2) = "DELETE * FROM WMESII WHERE ID_Compenso=?"
+            arrTransaction(3) = "DELETE * FROM WCOMP WHERE ID_Compenso=?"
+            arrValori(0) = {lIDCompenso}
+            arrValori(1) = {lIDCompenso}
+            arrValori(2) = {lIDCompenso}
+            arrValori(3) = {lIDCompenso}
             For i = iRiga + 1 To objCompensi.Rows.Count - 1
                 ReDim Preserve arrTransaction(arrTransaction.Length)
-                arrTransaction(arrTransaction.Length - 1) = "UPDATE WCOMP SET Riga=" & i & " WHERE ID_Compenso=" & objCompensi.Rows(i).Item("ID_Compenso")
+                ReDim Preserve arrValori(arrValori.Length)
+                arrTransaction(arrTransaction.Length - 1) = "UPDATE WCOMP SET Riga=? WHERE ID_Compenso=?"
+                arrValori(arrValori.Length - 1) = {i, objCompensi.Rows(i).Item("ID_Compenso")}
             Next
-            ManageDB.Query_Execute_Trans(arrTransaction, rifCodAzienda)
+            ManageDB.Query_Execute_Trans(arrTransaction, rifCodAzienda, arrValori)
 
             MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ShowForm(objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente"), objCompensi.Rows(IIf(iRiga > 0, iRiga - 1, 1)).Item("ID_Compenso"))
@@ -721,9 +737,9 @@ Partial Public Class frmCompensi
             Dim i As Integer
 
             strSQL = "SELECT DIPENDENTI.id_Dipendente FROM DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente "
-            strSQL &= " WHERE STORICO_DIP.ID_Periodo=" & rifIDPeriodo & " AND STORICO_DIP.Attivo = -1"
+            strSQL &= " WHERE STORICO_DIP.ID_Periodo=? AND STORICO_DIP.Attivo = -1"
             strSQL &= " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.id_Dipendente"
-            Query_Select(strSQL, rifCodAzienda, tDip)
+            Query_Select(strSQL, rifCodAzienda, tDip, rifIDPeriodo)
             For i = 0 To tDip.Rows.Count - 1
                 If tDip.Rows(i).Item(0) = objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente") Then
                     If i + iVerso < 0 Or i + iVerso >= tDip.Rows.Count Then Return False
@@ -824,9 +840,9 @@ Partial Public Class frmCompensi
         Dim strSQL As String
 
         strSQL = "SELECT EVENTI_GS.*, TAB_EVENTIGS.Des_evento FROM EVENTI_GS LEFT JOIN TAB_EVENTIGS ON EVENTI_GS.Cod_evento = TAB_EVENTIGS.Cod_evento "
-        strSQL &= " WHERE EVENTI_GS.Id_Dipendente=" & idDipendente
+        strSQL &= " WHERE EVENTI_GS.Id_Dipendente=?"
         strSQL &= " ORDER BY cDate(EVENTI_GS.Data_inizio_c)"
-        Query_Select(strSQL, rifCodAzienda, tEventi)
+        Query_Select(strSQL, rifCodAzienda, tEventi, idDipendente)
 
         lstEventi.Items.Clear()
         For Each rEvento As DataRow In tEventi.Rows
@@ -903,6 +919,7 @@ Partial Public Class frmCompensi
             End If
 
             Dim strSQL As String
+            Dim valori() As Object
             Dim sTipo As String = IIf(cbbTipoImpiego.SelectedIndex = 0, "D", "I")
             Dim sInizio As String = Format(dtpInizioEvento.Value, "dd/MM/yyyy")
             Dim sFine As String = IIf(dtpFineEvento.Checked, Format(dtpFineEvento.Value, "dd/MM/yyyy"), "")
@@ -911,15 +928,15 @@ Partial Public Class frmCompensi
             Dim sCausa As String = IIf(cbbCausaFine.SelectedValue Is Nothing, "", cbbCausaFine.SelectedValue & "")
 
             If lstEventi.SelectedItems.Count = 0 Then
-                strSQL = "INSERT INTO EVENTI_GS (Id_Periodo, Id_Dipendente, Data_inizio_c, Data_fine_c, Data_fine_a, Cod_evento, TipoImpiego) VALUES ("
-                strSQL &= rifIDPeriodo & "," & objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente")
-                strSQL &= ",'" & sInizio & "','" & sFine & "','" & sFineA & "','" & Apice(sCausa) & "','" & sTipo & "')"
+                strSQL = "INSERT INTO EVENTI_GS (Id_Periodo, Id_Dipendente, Data_inizio_c, Data_fine_c, Data_fine_a, Cod_evento, TipoImpiego) VALUES (?,?,?,?,?,?,?)"
+                valori = {rifIDPeriodo, objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente"), sInizio, sFine, sFineA, sCausa, sTipo}
             Else
-                strSQL = "UPDATE EVENTI_GS SET Data_inizio_c='" & sInizio & "', Data_fine_c='" & sFine & "', Data_fine_a='" & sFineA & "'"
-                strSQL &= ", Cod_evento='" & Apice(sCausa) & "', TipoImpiego='" & sTipo & "'"
-                strSQL &= " WHERE Id_Evento=" & CType(lstEventi.SelectedItems(0).Tag, DataRow).Item("Id_Evento")
+                strSQL = "UPDATE EVENTI_GS SET Data_inizio_c=?, Data_fine_c=?, Data_fine_a=?"
+                strSQL &= ", Cod_evento=?, TipoImpiego=?"
+                strSQL &= " WHERE Id_Evento=?"
+                valori = {sInizio, sFine, sFineA, sCausa, sTipo, CType(lstEventi.SelectedItems(0).Tag, DataRow).Item("Id_Evento")}
             End If
-            Query_Execute(strSQL, rifCodAzienda)
+            Query_Execute(strSQL, rifCodAzienda, True, valori)
 
             MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
             CaricaEventi(objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente"))
@@ -939,7 +956,7 @@ Partial Public Class frmCompensi
             If MessageBox.Show("Si conferma l'eliminazione del contratto?", "NORLEBEX", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then
                 Exit Sub
             End If
-            Query_Execute("DELETE * FROM EVENTI_GS WHERE Id_Evento=" & CType(lstEventi.SelectedItems(0).Tag, DataRow).Item("Id_Evento"), rifCodAzienda)
+            Query_Execute("DELETE * FROM EVENTI_GS WHERE Id_Evento=?", rifCodAzienda, True, {CType(lstEventi.SelectedItems(0).Tag, DataRow).Item("Id_Evento")})
 
             MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
             CaricaEventi(objCompensi.Rows(iRiga).Item("Dipendenti.ID_Dipendente"))
