@@ -368,7 +368,7 @@ Public Class ManageDB
     ''' </summary>
     ''' <param name="sSql">Array di stringhe contenente le query da eseguire</param>
     ''' <remarks></remarks>
-    Public Shared Function Query_Execute_Trans_MDBPeriodo(ByVal sSql() As String, ByVal sDBPath As String) As Boolean
+    Public Shared Function Query_Execute_Trans_MDBPeriodo(ByVal sSql() As String, ByVal sDBPath As String, Optional ByVal valori()() As Object = Nothing) As Boolean
         Dim Tmp As Int32
         Dim MyTrans As OleDb.OleDbTransaction
         '--------------------------------------------------
@@ -393,6 +393,7 @@ Public Class ManageDB
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
                     MyComm.CommandText = sSQL(Tmp)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
                     MyComm.Connection = MyConn
                     MyComm.Transaction = MyTrans
                     MyComm.ExecuteNonQuery()

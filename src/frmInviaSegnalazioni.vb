@@ -173,10 +173,9 @@ Public Class frmInviaSegnalazioni
             ' The order matters: each child table is emptied while its parent rows still exist,
             ' because the IN subqueries read WCOMP. Deleting a parent first would
             ' empty the subquery and leave the child rows of other periods in place.
-            ' EVENTI, RETRIBUZIONI, CREDITI_M and DEBITI_M no longer exist (Update60000): a period's
-            ' data are now STORICO_DIP, WCOMP with its children and EVENTI_GS; empty slots are skipped.
             Dim queries(9) As String
-            queries(0) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo <> " & lIDPeriodo
+            Dim valori(9)() As Object
+            queries(0) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo <> ?"
             queries(2) = "DELETE * FROM STORICO_DIP WHERE ID_Periodo <> " & lIDPeriodo
             queries(3) = "DELETE * FROM WMESIC WHERE ID_Compenso IN ("
             queries(3) = queries(3) & "SELECT ID_Compenso FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo & ")"
@@ -186,10 +185,11 @@ Public Class frmInviaSegnalazioni
             queries(5) = queries(5) & "SELECT ID_Compenso FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo & ")"
             queries(6) = "DELETE * FROM WCOMP WHERE ID_Periodo <> " & lIDPeriodo
             queries(9) = "DELETE * FROM STORICO_AZ WHERE ID_Periodo <> " & lIDPeriodo
+            valori(0) = {lIDPeriodo}
 
             ' The deletes run on the copy in the working folder, never on the database at
             ' sPdbCliente.
-            Query_Execute_Trans_MDBPeriodo(queries, GetApplicationPath() & "Segnalazioni\" & sDettSegnalazione & "\" & sMDBPeriodo)
+            Query_Execute_Trans_MDBPeriodo(queries, GetApplicationPath() & "Segnalazioni\" & sDettSegnalazione & "\" & sMDBPeriodo, valori)
 
             'Compatto gli MDB per risparmiare spazio
             Dim sOrigine As String = GetApplicationPath() & "Segnalazioni\" & sDettSegnalazione & "\" & sMDBPeriodo

@@ -390,21 +390,22 @@ Public Class frmMDI
 
             For i = 0 To dt.Rows.Count - 1
                 iPeriodo = dt.Rows(i)("Id_periodo")
+                Dim vPeriodo() As Object = {iPeriodo}
                 ' The deletes run child-first. WCONTR, WMESIC and WMESII rows are found only
                 ' through their WCOMP rows, so WCOMP must still exist when these statements run.
                 ' STORICO_AZ goes last because its ID_Periodo is the key every other statement
                 ' filters on.
-                sDel(0) = "DELETE * FROM WCONTR WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
-                sDel(1) = "DELETE * FROM WMESIC WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
-                sDel(2) = "DELETE * FROM WMESII WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = " & iPeriodo & ")"
-                sDel(3) = "DELETE * FROM WCOMP WHERE ID_Periodo = " & iPeriodo
-                sDel(4) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo = " & iPeriodo
+                sDel(0) = "DELETE * FROM WCONTR WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = ?)"
+                sDel(1) = "DELETE * FROM WMESIC WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = ?)"
+                sDel(2) = "DELETE * FROM WMESII WHERE id_Compenso IN (SELECT id_Compenso FROM WCOMP WHERE ID_Periodo = ?)"
+                sDel(3) = "DELETE * FROM WCOMP WHERE ID_Periodo = ?"
+                sDel(4) = "DELETE * FROM EVENTI_GS WHERE Id_Periodo = ?"
                 sDel(5) = "DELETE * FROM STORICO_DIP WHERE ID_Periodo = " & iPeriodo
                 sDel(6) = "DELETE * FROM STORICO_AZ WHERE ID_Periodo = " & iPeriodo
 
                 ' There is one call for each period. If a call throws, the loop stops at the
                 ' Catch, and periods already handled stay deleted.
-                Connection_Execute_Trans(sDel, Connessione)
+                Connection_Execute_Trans(sDel, Connessione, {vPeriodo, vPeriodo, vPeriodo, vPeriodo, vPeriodo, Nothing, Nothing})
 
             Next
 
