@@ -4,8 +4,6 @@ Imports Mono.Data.Sqlite
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbCommand
-        Implements IDisposable
-
         Public Property CommandText As String = ""
         Public Property CommandType As CommandType = CommandType.Text
         Public Property CommandTimeout As Integer = 30
@@ -18,10 +16,6 @@ Namespace Global.System.Data.OleDb
         Friend lAlias As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal cmdText As String)
-            CommandText = cmdText
         End Sub
 
         Public Sub New(ByVal cmdText As String, ByVal conn As OleDbConnection)
@@ -55,9 +49,6 @@ Namespace Global.System.Data.OleDb
             End If
             Return cmd
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace

@@ -4,8 +4,6 @@ Imports Mono.Data.Sqlite
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbDataAdapter
-        Implements IDisposable
-
         Public Property SelectCommand As OleDbCommand
         Public Property InsertCommand As OleDbCommand
 
@@ -150,9 +148,6 @@ Namespace Global.System.Data.OleDb
             End Try
             Return n
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace

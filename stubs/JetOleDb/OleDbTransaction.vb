@@ -4,8 +4,6 @@ Imports Mono.Data.Sqlite
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbTransaction
-        Implements IDisposable
-
         Friend Connection As OleDbConnection
         Friend Sqlite As SqliteTransaction
 
@@ -20,10 +18,6 @@ Namespace Global.System.Data.OleDb
 
         Public Sub Rollback()
             Sqlite.Rollback()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Sqlite.Dispose()
         End Sub
     End Class
 
