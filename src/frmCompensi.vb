@@ -284,13 +284,6 @@ Partial Public Class frmCompensi
             strSQL &= " ORDER BY WCOMP.Riga"
             objCompensi = New DataTable
             Query_Select(strSQL, rifCodAzienda, objCompensi, rifIDPeriodo, idDipendente)
-            If objCompensi.Rows.Count = 0 Then
-                ' An active collaborator always has Riga 1 in the period (frmAnagraficaDipendente
-                ' inserts it): when it is missing it is inserted the same way.
-                Query_Execute("INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) " & _
-                              " VALUES (?,?,1,?,?,1,0,0)", rifCodAzienda, True, {idDipendente, rifIDPeriodo, CInt(rifUltimoAnno), CInt(rifUltimoMese)})
-                Query_Select(strSQL, rifCodAzienda, objCompensi, rifIDPeriodo, idDipendente)
-            End If
 
             iRiga = 0
             For i = 0 To objCompensi.Rows.Count - 1
@@ -416,22 +409,11 @@ Partial Public Class frmCompensi
     End Sub
 
     ''' <summary>
-    ''' Checks before a save. Besides the amounts and the payment month (okPeriodo: within the five
-    ''' years before the declaration and not after it), a pay record must pass the congruency
-    ''' checks 1 to 5 of Main.ControlliPreStampe.
+    ''' Checks before a save: the payment month is chosen and okPeriodo admits it (within the five
+    ''' years before the declaration and not after it).
     ''' </summary>
     Private Function Controlli() As Boolean
         Try
-            If Not IsNumeric(txtCompenso.Text) Then
-                MessageBox.Show("Valorizzare correttamente il compenso corrisposto.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                txtCompenso.Focus()
-                Return False
-            End If
-            If Not IsNumeric(txtImponibile.Text) Then
-                MessageBox.Show("Valorizzare correttamente la retribuzione imponibile.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                txtImponibile.Focus()
-                Return False
-            End If
             If cbbMesePagamento.Text = "" Or cbbAnnoPagamento.Text = "" Then
                 MessageBox.Show("Selezionare il periodo di pagamento.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 cbbMesePagamento.Focus()
@@ -440,48 +422,6 @@ Partial Public Class frmCompensi
             ' okPeriodo gives its own message.
             If Not okPeriodo(cbbMesePagamento.Text, cbbAnnoPagamento.Text) Then
                 cbbMesePagamento.Focus()
-                Return False
-            End If
-            ' The totals read Cod_qualifica of every pay record.
-            If cbbQualifica.SelectedValue Is Nothing Then
-                MessageBox.Show("Selezionare la qualifica.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                cbbQualifica.Focus()
-                Return False
-            End If
-            If chkAssicurato.Checked And cbbRegimiPrevidenziali.SelectedValue Is Nothing Then
-                MessageBox.Show("Selezionare l'altro regime previdenziale.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                cbbRegimiPrevidenziali.Focus()
-                Return False
-            End If
-            ' Check 1: a paid amount needs its months worked; check 4: months worked need an amount.
-            If CDec(txtCompenso.Text) > 0 And lstPeriodiLavorati.Items.Count = 0 Then
-                MessageBox.Show("Indicare i periodi lavorati del compenso.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                lstMesi.Focus()
-                Return False
-            End If
-            If CDec(txtCompenso.Text) = 0 And lstPeriodiLavorati.Items.Count > 0 Then
-                MessageBox.Show("Periodi lavorati senza il compenso.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                txtCompenso.Focus()
-                Return False
-            End If
-            ' Check 2: the number of injury months is the number of insured periods.
-            If Not IsNumeric(txtNmesi_Inf.Text) OrElse CInt(txtNmesi_Inf.Text) <> lstPeriodiInfortuni.Items.Count Then
-                MessageBox.Show("Il n. mesi infortuni è diverso dal n. dei periodi assicurati.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                txtNmesi_Inf.Focus()
-                Return False
-            End If
-            ' Check 3: the injury insurance starts with 11/2019.
-            For Each sMese As String In lstPeriodiInfortuni.Items
-                If CInt(Microsoft.VisualBasic.Right(sMese, 4)) * 100 + CInt(Microsoft.VisualBasic.Left(sMese, 2)) < 201911 Then
-                    MessageBox.Show("Periodi assicurati precedenti 11/2019 non ammessi.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                    lstPeriodiInfortuni.Focus()
-                    Return False
-                End If
-            Next
-            ' Check 5: paid after 10/2019, 3000 or more, no injury months.
-            If CInt(cbbAnnoPagamento.Text) * 100 + CInt(cbbMesePagamento.Text) > 201910 And CDec(txtCompenso.Text) >= 3000 And lstPeriodiInfortuni.Items.Count = 0 Then
-                MessageBox.Show(GetErrorePreStampe(5) & ".", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                lstMesi_inf.Focus()
                 Return False
             End If
             Return True
@@ -904,17 +844,6 @@ Partial Public Class frmCompensi
             If cbbTipoImpiego.SelectedIndex < 0 Then
                 MessageBox.Show("Selezionare il tipo di impiego.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 cbbTipoImpiego.Focus()
-                Exit Sub
-            End If
-            ' Main.ControlliPreStampe check 9.
-            If cbbTipoImpiego.SelectedIndex = 0 And Not dtpFineEvento.Checked Then
-                MessageBox.Show("Indicare la data di fine del contratto a tempo determinato.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                dtpFineEvento.Focus()
-                Exit Sub
-            End If
-            If (dtpFineEvento.Checked And dtpFineEvento.Value.Date < dtpInizioEvento.Value.Date) Or (dtpFineAnticipata.Checked And dtpFineAnticipata.Value.Date < dtpInizioEvento.Value.Date) Then
-                MessageBox.Show("La data di fine precede la data di inizio del contratto.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                dtpInizioEvento.Focus()
                 Exit Sub
             End If
 

@@ -22,11 +22,9 @@ Partial Class frmSelezionaDB
         Me.lblRegistro = New System.Windows.Forms.Label
         Me.txtRegistro = New System.Windows.Forms.TextBox
         Me.cmdSfoglia = New System.Windows.Forms.Button
-        Me.chkNuovo = New System.Windows.Forms.CheckBox
         Me.cmdConferma = New System.Windows.Forms.Button
         Me.cmdUscita = New System.Windows.Forms.Button
         Me.objOpenFile = New System.Windows.Forms.OpenFileDialog
-        Me.fbdCartella = New System.Windows.Forms.FolderBrowserDialog
         Me.SuspendLayout()
         '
         'lblRegistro
@@ -53,16 +51,6 @@ Partial Class frmSelezionaDB
         Me.cmdSfoglia.TabIndex = 2
         Me.cmdSfoglia.Text = "Sfoglia..."
         Me.cmdSfoglia.UseVisualStyleBackColor = True
-        '
-        'chkNuovo
-        '
-        Me.chkNuovo.AutoSize = True
-        Me.chkNuovo.Location = New System.Drawing.Point(12, 66)
-        Me.chkNuovo.Name = "chkNuovo"
-        Me.chkNuovo.Size = New System.Drawing.Size(260, 17)
-        Me.chkNuovo.TabIndex = 3
-        Me.chkNuovo.Text = "Crea un nuovo registro nella cartella indicata"
-        Me.chkNuovo.UseVisualStyleBackColor = True
         '
         'cmdConferma
         '
@@ -96,7 +84,6 @@ Partial Class frmSelezionaDB
         Me.Controls.Add(Me.lblRegistro)
         Me.Controls.Add(Me.txtRegistro)
         Me.Controls.Add(Me.cmdSfoglia)
-        Me.Controls.Add(Me.chkNuovo)
         Me.Controls.Add(Me.cmdConferma)
         Me.Controls.Add(Me.cmdUscita)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -112,9 +99,7 @@ Partial Class frmSelezionaDB
     Friend WithEvents lblRegistro As System.Windows.Forms.Label
     Friend WithEvents txtRegistro As System.Windows.Forms.TextBox
     Friend WithEvents cmdSfoglia As System.Windows.Forms.Button
-    Friend WithEvents chkNuovo As System.Windows.Forms.CheckBox
     Friend WithEvents cmdConferma As System.Windows.Forms.Button
     Friend WithEvents cmdUscita As System.Windows.Forms.Button
     Friend WithEvents objOpenFile As System.Windows.Forms.OpenFileDialog
-    Friend WithEvents fbdCartella As System.Windows.Forms.FolderBrowserDialog
 End Class

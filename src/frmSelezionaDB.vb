@@ -2,17 +2,10 @@ Imports System.IO
 Imports System.Xml
 
 ''' <summary>
-''' Scelta del registro delle aziende: un registro esistente (cartella e file) oppure un nuovo
-''' registro in una cartella, copiato da quello fornito con il programma. La scelta è scritta in
-''' IniDasm.xml (LocazioneDB, NomeDbRegistro) e, se il registro è valido, si passa all'elenco
-''' delle aziende.
+''' Scelta del registro delle aziende (cartella e file). La scelta è scritta in IniDasm.xml
+''' (LocazioneDB, NomeDbRegistro) e, se il registro è valido, si passa all'elenco delle aziende.
 ''' </summary>
 Public Class frmSelezionaDB
-
-    ''' <summary>
-    ''' Il registro vuoto fornito con il programma, nella sua cartella Template.
-    ''' </summary>
-    Private Const NOME_REGISTRO As String = "dbRegistro.mdb"
 
     Public Sub New()
         InitializeComponent()
@@ -31,14 +24,9 @@ Public Class frmSelezionaDB
     End Sub
 
     Private Sub cmdSfoglia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSfoglia.Click
-        ' Per un nuovo registro si sceglie la cartella, altrimenti il file.
-        If chkNuovo.Checked Then
-            If fbdCartella.ShowDialog() = Windows.Forms.DialogResult.OK Then txtRegistro.Text = fbdCartella.SelectedPath
-        Else
-            objOpenFile.Filter = "Access file (*.mdb)|*.mdb"
-            objOpenFile.FileName = ""
-            If objOpenFile.ShowDialog() = Windows.Forms.DialogResult.OK Then txtRegistro.Text = objOpenFile.FileName
-        End If
+        objOpenFile.Filter = "Access file (*.mdb)|*.mdb"
+        objOpenFile.FileName = ""
+        If objOpenFile.ShowDialog() = Windows.Forms.DialogResult.OK Then txtRegistro.Text = objOpenFile.FileName
     End Sub
 
     Private Sub cmdConferma_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdConferma.Click
@@ -52,27 +40,13 @@ Public Class frmSelezionaDB
                 Exit Sub
             End If
 
-            If chkNuovo.Checked Then
-                If Not Directory.Exists(sPercorso) Then
-                    MessageBox.Show("Cartella non trovata.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    Exit Sub
-                End If
-                sCartella = FineCartella(sPercorso)
-                sNome = NOME_REGISTRO
-                If File.Exists(sCartella & sNome) Then
-                    If MessageBox.Show("Nella cartella è già presente un registro." & vbLf & "Si desidera utilizzarlo?", "NORLEBEX", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then Exit Sub
-                Else
-                    File.Copy(GetApplicationPath() & "Template\" & NOME_REGISTRO, sCartella & sNome)
-                End If
-            Else
-                If Not File.Exists(sPercorso) Then
-                    MessageBox.Show("File non trovato.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    Exit Sub
-                End If
-                sPercorso = Path.GetFullPath(sPercorso)
-                sCartella = FineCartella(sPercorso.Substring(0, sPercorso.LastIndexOfAny(New Char() {"\"c, "/"c})))
-                sNome = sPercorso.Substring(sPercorso.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+            If Not File.Exists(sPercorso) Then
+                MessageBox.Show("File non trovato.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
             End If
+            sPercorso = Path.GetFullPath(sPercorso)
+            sCartella = FineCartella(sPercorso.Substring(0, sPercorso.LastIndexOfAny(New Char() {"\"c, "/"c})))
+            sNome = sPercorso.Substring(sPercorso.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
 
             ScriviFileIni(sCartella, sNome)
 

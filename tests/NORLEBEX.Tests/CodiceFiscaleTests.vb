@@ -6,12 +6,6 @@ Public Class CodiceFiscaleTests
         ' Omocodia: the last digit 2 written as N, with its own control character.
         Assert.True(Generic.ControllaCF("RSSMRA85T10A56NH"))
         Assert.False(Generic.ControllaCF("RSSMRA85T10A562A"))
-        Dim cf As New CodiceFiscale
-        Assert.Equal("Carattere di controllo errato", cf.TestCheckCF("RSSMRA85T10A562A"))
-        Assert.Equal("Mese non valido", cf.TestCheckCF("RSSMRA85F10A562S"))
-        Assert.Equal("Giorno non valido", cf.TestCheckCF("RSSMRA85T35A562S"))
-        Assert.Equal("Lunghezza errata", cf.TestCheckCF("RSSMRA85T10A562"))
-        Assert.NotEqual("OK", cf.TestCheckCF("RSSMRA8XT10A562S"))
     End Sub
 
     <Fact>

@@ -24,15 +24,6 @@ Public Class CompanyTests
         End Using
     End Sub
 
-    ''' <summary>A collaborator of the open period, as the card saves one (the inactive without WCOMP).</summary>
-    Private Shared Function Giornalista(ByVal sCognome As String, ByVal sNome As String, Optional ByVal bAttivo As Boolean = True) As Long
-        ManageDB.Query_Execute_Trans({
-            "INSERT INTO DIPENDENTI (Cod_fiscale, Cognome, Nome, Data_nascita, Sesso) VALUES ('CF" & sCognome & "', '" & sCognome & "', '" & sNome & "', '01/01/1980', 'M')",
-            "INSERT INTO STORICO_DIP (id_dipendente, ID_Periodo, Attivo, Nuovo, Modificato, flCoCoCo) SELECT id_dipendente, " & Main.rifIDPeriodo & ", " & If(bAttivo, -1, 0) & ", -1, -1, -1 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'",
-            If(bAttivo, "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) SELECT id_dipendente, " & Main.rifIDPeriodo & ", 1, 2024, 5, 1, 0, 0 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'", "")}, "0001")
-        Return Leggi("SELECT id_Dipendente FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'").Rows(0)(0)
-    End Function
-
     Private Shared Function Leggi(ByVal sSQL As String) As DataTable
         Dim dt As New DataTable
         ManageDB.Query_Select(sSQL, "0001", dt)

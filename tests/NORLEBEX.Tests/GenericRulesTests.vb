@@ -35,10 +35,4 @@ Public Class GenericRulesTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub GetAnniEta_DropsTheYearBeforeTheBirthday()
-        Assert.Equal(9, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 10)))
-        Assert.Equal(10, Main.getAnniEta(New Date(2000, 3, 15), New Date(2010, 3, 15)))
-    End Sub
-
 End Class

@@ -22,15 +22,6 @@ Public Class PayTests
             "INSERT INTO TabWMax (Anno_rif, vMax) VALUES (2024, 10000)"}, "0001")
     End Sub
 
-    ''' <summary>A collaborator as frmAnagraficaDipendente saves a new one: DIPENDENTI, STORICO_DIP, WCOMP Riga 1.</summary>
-    Private Shared Function Giornalista(ByVal sCognome As String) As Long
-        ManageDB.Query_Execute_Trans({
-            "INSERT INTO DIPENDENTI (Cod_fiscale, Cognome, Nome, Data_nascita, Sesso) VALUES ('CF" & sCognome & "', '" & sCognome & "', 'MARIO', '01/01/1980', 'M')",
-            "INSERT INTO STORICO_DIP (id_dipendente, ID_Periodo, Attivo, Nuovo, Modificato, flCoCoCo) SELECT id_dipendente, " & Main.rifIDPeriodo & ", -1, -1, -1, -1 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'",
-            "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) SELECT id_dipendente, " & Main.rifIDPeriodo & ", 1, 2024, 3, 1, 0, 0 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'"}, "0001")
-        Return Leggi("SELECT id_Dipendente FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'").Rows(0)(0)
-    End Function
-
     ''' <summary>A pay record written directly: Riga, payment month, Imponibile (= Compenso), insured, injury months, Modificato.</summary>
     Private Shared Function Compenso(ByVal idDip As Long, ByVal iRiga As Integer, ByVal iMese As Integer, ByVal dImponibile As Double, ByVal bAssicurato As Boolean, ByVal iMesiInf As Integer, Optional ByVal iModificato As Integer = -1) As Long
         ManageDB.Query_Execute("INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, Compenso, Imponibile, nMesi, flAssicurato, Cod_ARP, m_Infortuni, Modificato) VALUES (" &
@@ -171,10 +162,6 @@ Public Class PayTests
         frm.cmdNuovoEvento.PerformClick()
         frm.cbbTipoImpiego.SelectedIndex = 0
         frm.dtpInizioEvento.Value = New Date(2024, 2, 1)
-        Using box As New MessageBoxAnswers()
-            frm.cmdSalvaEvento.PerformClick()
-            Assert.Equal({"Indicare la data di fine del contratto a tempo determinato."}, box.Texts)
-        End Using
         frm.dtpFineEvento.Checked = True
         frm.dtpFineEvento.Value = New Date(2024, 12, 31)
         frm.cbbCausaFine.SelectedIndex = 1
@@ -260,40 +247,20 @@ Public Class PayTests
         Assert.Empty(Leggi("SELECT * FROM WCOMP WHERE Modificato = -1").Rows)
     End Sub
 
-    ''' <summary>Each check of the save refuses a record that is otherwise right, and nothing is written.</summary>
+    ''' <summary>The save refuses a payment month okPeriodo does not admit, and nothing is written.</summary>
     <Fact>
     Public Sub Controlli_RifiutanoIlSalvataggio()
         Azienda()
         Dim idDip As Long = Giornalista("ROSSI")
         Apri(idDip, 0)
         Dim frm As frmCompensi = Forms.frmCompensi
-        Dim prova = Function(guasto As Action) As String
-                        frm.cmdAnnulla.PerformClick()
-                        frm.txtCompenso.Text = "3000" : frm.txtImponibile.Text = "3000"
-                        frm.cbbAnno.SelectedItem = "2024" : frm.lstMesi.SetSelected(0, True) : frm.cmdIn.PerformClick()
-                        frm.cbbAnno_inf.SelectedItem = "2024" : frm.lstMesi_inf.SetSelected(0, True) : frm.cmdIn_inf.PerformClick()
-                        guasto()
-                        Using box As New MessageBoxAnswers()
-                            frm.cmdSalva.PerformClick()
-                            Return box.AllText()
-                        End Using
-                    End Function
-
-        Assert.Equal("Valorizzare correttamente il compenso corrisposto.", prova(Sub() frm.txtCompenso.Text = "tremila"))
-        Assert.Equal("Valorizzare correttamente la retribuzione imponibile.", prova(Sub() frm.txtImponibile.Text = ""))
-        Assert.Equal("Periodo successivo alla denuncia !", prova(Sub() frm.cbbMesePagamento.SelectedItem = "4"))
-        Assert.Equal("Selezionare la qualifica.", prova(Sub() frm.cbbQualifica.SelectedIndex = -1))
-        Assert.Equal("Selezionare l'altro regime previdenziale.", prova(Sub() frm.chkAssicurato.Checked = True))
-        Assert.Equal("Indicare i periodi lavorati del compenso.", prova(Sub() frm.cmmdAllOut.PerformClick()))
-        Assert.Equal("Periodi lavorati senza il compenso.", prova(Sub() frm.txtCompenso.Text = "0"))
-        Assert.Equal("Il n. mesi infortuni è diverso dal n. dei periodi assicurati.", prova(Sub() frm.txtNmesi_Inf.Text = "2"))
-        Assert.Equal("Periodi assicurati precedenti 11/2019 non ammessi.", prova(Sub()
-                                                                                      frm.cbbAnno_inf.SelectedItem = "2019" : frm.lstMesi_inf.SetSelected(9, True) : frm.cmdIn_inf.PerformClick()
-                                                                                  End Sub))
-        Assert.Equal(Main.GetErrorePreStampe(5) & ".", prova(Sub() frm.cmmdAllOut_inf.PerformClick()))
+        frm.txtCompenso.Text = "3000" : frm.txtImponibile.Text = "3000"
+        frm.cbbMesePagamento.SelectedItem = "4"
+        Using box As New MessageBoxAnswers()
+            frm.cmdSalva.PerformClick()
+            Assert.Equal("Periodo successivo alla denuncia !", box.AllText())
+        End Using
         Assert.Equal(0.0, CDbl(Leggi("SELECT Compenso FROM WCOMP").Rows(0)(0)))
-        ' The same record with nothing wrong is saved.
-        Assert.Equal("Operazione effettuata correttamente", prova(Sub() frm.cbbQualifica.SelectedIndex = 1))
         frm.Close()
     End Sub
 

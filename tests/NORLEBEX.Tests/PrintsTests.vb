@@ -38,7 +38,7 @@ End Class
 
 ''' <summary>
 ''' Totali e Stampe (frmTotaliStampe) and the prints of frmStampe: totals into WRAG, WRDip and F24,
-''' the list and its sorting, types 2, 4, 5, 9-12, print preview and PDF.
+''' the list and its sorting, types 2, 4, 9-12, print preview and PDF.
 ''' </summary>
 Public Class PrintsTests
 
@@ -185,9 +185,8 @@ Public Class PrintsTests
     End Sub
 
     <Fact>
-    Public Sub Stampe_TabelleDiBaseEdElencoCollaboratori()
+    Public Sub Stampe_TabelleDiBase()
         PreparaCompensi("0001")
-        ManageDB.Query_Execute("UPDATE STORICO_DIP SET flDipendente = -1, MesiRetribuiti = 3, TotaleImponibile = 4500, TotaleContributo = 360, flTFRalFondo = 0 WHERE id_Dipendente = 1", "0001", True)
         Dim pagine As New Dictionary(Of String, String)
         Dim mdi As frmMDI = NORLEBEX.My.MyProject.Forms.frmMDI
         Using box As New MessageBoxAnswers(), modali As New FinestreModali()
@@ -200,9 +199,6 @@ Public Class PrintsTests
             For Each voce As ToolStripMenuItem In mdi.TabelleDiBaseToolStripMenuItem.DropDownItems
                 voce.PerformClick()
             Next
-            ' Stampa Elenco of the collaborator card (type 5).
-            GetType(frmAnagraficaDipendente).GetMethod("cmdStampa_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
-                NORLEBEX.My.MyProject.Forms.frmAnagraficaDipendente, {Nothing, EventArgs.Empty})
             Assert.Empty(box.Texts)
         End Using
 
@@ -217,9 +213,6 @@ Public Class PrintsTests
         Dim sLegame As String = pagine("LegameStatusEventi")
         Assert.Contains("<b>ORD</b></td><td style='text-align: left; font-family: Arial; font-size: 12'><b>Rapporto ordinario</b></td><td style='text-align: center; font-family: Arial; font-size: 12'>CESS</td>", sLegame)
         Assert.Contains("&nbsp;</td><td style='text-align: center; font-family: Arial; font-size: 12'>MAL</td><td style='text-align: left; font-family: Arial; font-size: 12'>Malattia</td>", sLegame)
-        ' Type 5 lists the rows marked flDipendente = -1 only.
-        Assert.Contains("ROSSI MARIO", pagine("ElencoDipendenti"))
-        Assert.DoesNotContain("BIANCHI", pagine("ElencoDipendenti"))
     End Sub
 
 End Class

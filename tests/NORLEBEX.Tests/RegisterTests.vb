@@ -80,21 +80,20 @@ Public Class RegisterTests
     End Sub
 
     <Fact>
-    Public Sub SelezionaRegistro_NuovoRegistroInUnaCartellaOppureUnFileNonValido()
+    Public Sub SelezionaRegistro_UnRegistroEsistenteOppureUnFileNonValido()
         TestEnv.Reset()
         Avvio()
         Dim sCartella As String = Path.Combine(TestEnv.AppDir, "DB", "Altro")
         Directory.CreateDirectory(sCartella)
+        File.Copy(Path.Combine(TestEnv.AppDir, "DB", TestEnv.NomeRegistro), Path.Combine(sCartella, "Registro.mdb"))
         Using box As New MessageBoxAnswers()
             Forms.frmMDI.SelezionaRegistroToolStripMenuItem.PerformClick()
-            Forms.frmSelezionaDB.chkNuovo.Checked = True
-            Forms.frmSelezionaDB.txtRegistro.Text = sCartella
+            Forms.frmSelezionaDB.txtRegistro.Text = Path.Combine(sCartella, "Registro.mdb")
             Forms.frmSelezionaDB.cmdConferma.PerformClick()
             Assert.Empty(box.Texts)
         End Using
-        Assert.True(File.Exists(Path.Combine(sCartella, "dbRegistro.mdb")))
         Assert.Equal(sCartella & "\", Generic.GetLocazioneDB())
-        Assert.Equal("dbRegistro.mdb", Generic.GetNomeDBregistro())
+        Assert.Equal("Registro.mdb", Generic.GetNomeDBregistro())
         Assert.False(Generic.IsInvalidFileIni())
         Assert.True(Forms.frmElencoAziende.Visible)
 

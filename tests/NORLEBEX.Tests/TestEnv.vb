@@ -9,7 +9,7 @@ Public Module TestEnv
 
     Public Const NomeRegistro As String = "dbRegistro.mdb"
 
-    ' The template and the empty registry as the build laid them, read once per test run, so that a
+    ' The template and the empty registry as the build made them, read once per test run, so that a
     ' test that changes the template leaves the next one a fresh copy.
     Private templateBase As Byte()
     Private registroVuoto As Byte()
@@ -35,14 +35,14 @@ Public Module TestEnv
             NORLEBEX.My.MyProject.Forms.frmMDI.Dispose()
         End Using
         If templateBase Is Nothing Then
-            ' The build output folder, where the build laid the template and the empty registry.
+            ' The build output folder, where the build laid the template; the empty registry is the one
+            ' the program's build makes (src\obj\Database) and lays as DB\dbRegistro.mdb when missing.
             Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(Generic).Assembly.CodeBase).LocalPath)
             templateBase = File.ReadAllBytes(Path.Combine(sBuild, "Template", "dbNORLEBEXBase.mdb"))
-            registroVuoto = File.ReadAllBytes(Path.Combine(sBuild, "Template", NomeRegistro))
+            registroVuoto = File.ReadAllBytes(Path.Combine(sBuild, "..", "..", "..", "..", "..", "src", "obj", "Database", NomeRegistro))
         End If
         Directory.CreateDirectory(Path.Combine(AppDir, "Template"))
         File.WriteAllBytes(Path.Combine(AppDir, "Template", "dbNORLEBEXBase.mdb"), templateBase)
-        File.WriteAllBytes(Path.Combine(AppDir, "Template", NomeRegistro), registroVuoto)
 
         File.WriteAllText(Path.Combine(AppDir, "IniDasm.xml"),
             "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
@@ -104,6 +104,20 @@ Public Module TestEnv
         Main.rifUltimoMese = mese.ToString("00")
         Main.rifUltimoAnno = anno.ToString()
         Return sFile
+    End Function
+
+    ''' <summary>
+    ''' A collaborator of the open period, as the card saves one: DIPENDENTI, STORICO_DIP and, when
+    ''' active, WCOMP Riga 1 paid in the period. Returns his id_Dipendente.
+    ''' </summary>
+    Public Function Giornalista(ByVal sCognome As String, Optional ByVal sNome As String = "MARIO", Optional ByVal bAttivo As Boolean = True) As Long
+        ManageDB.Query_Execute_Trans({
+            "INSERT INTO DIPENDENTI (Cod_fiscale, Cognome, Nome, Data_nascita, Sesso) VALUES ('CF" & sCognome & "', '" & sCognome & "', '" & sNome & "', '01/01/1980', 'M')",
+            "INSERT INTO STORICO_DIP (id_dipendente, ID_Periodo, Attivo, Nuovo, Modificato, flCoCoCo) SELECT id_dipendente, " & Main.rifIDPeriodo & ", " & If(bAttivo, -1, 0) & ", -1, -1, -1 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'",
+            If(bAttivo, "INSERT INTO WCOMP (id_Dipendente, ID_Periodo, Riga, Anno_Comp, Mese_Comp, Cod_qualifica, flAssicurato, m_Infortuni) SELECT id_dipendente, " & Main.rifIDPeriodo & ", 1, " & Main.rifUltimoAnno & ", " & Main.rifUltimoMese & ", 1, 0, 0 FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'", "")}, Main.rifCodAzienda)
+        Dim dt As New System.Data.DataTable
+        ManageDB.Query_Select("SELECT id_Dipendente FROM DIPENDENTI WHERE Cognome = '" & sCognome & "'", Main.rifCodAzienda, dt)
+        Return dt.Rows(0)(0)
     End Function
 
 End Module
