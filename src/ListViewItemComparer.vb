@@ -1,6 +1,7 @@
 ''' <summary>
-''' Sorts the rows of a ListView by the text of one column (by value when both are numbers), reversed
-''' when the order is Descending.
+''' Sorts the rows of a ListView by the text of one column (by value when both are numbers, as dates
+''' when both are dates, such as the periods MM/YYYY of the company list), reversed when the order is
+''' Descending.
 ''' Used by the company list and by the list of pay records in Totali e Stampe.
 ''' </summary>
 Public Class ListViewItemComparer
@@ -21,6 +22,8 @@ Public Class ListViewItemComparer
         ' Amounts and counts are shown formatted ("1.234,56"), so two numbers compare by value.
         If IsNumeric(sX) And IsNumeric(sY) Then
             returnVal = CDbl(sX).CompareTo(CDbl(sY))
+        ElseIf IsDate(sX) And IsDate(sY) Then
+            returnVal = CDate(sX).CompareTo(CDate(sY))
         Else
             returnVal = String.Compare(sX, sY)
         End If

@@ -7,7 +7,7 @@ Module Main
     Public Const sNomeApplicazioneMessaggi As String = "NORLEBEX"
     Public Const sOperazioneOK As String = "Operazione effettuata correttamente"
     Public Const sErrorMessage As String = "Si è verificato un errore interno. Contattare il supporto Syneza."
-    Public rifCodAzienda As String
+    Public rifCodAzienda As String = ""
     Public rifRagSocAzienda As String
     Public rifUltimoMese As String
     Public rifUltimoAnno As String

@@ -341,8 +341,6 @@ Public Class frmDatiAzienda
                     Return False
                 End If
 
-                ' This runs before cmdSalva_Click sets rifTipoRAI to "C", so it uses whatever
-                ' value Main holds at that point.
                 If System.IO.File.Exists(Generic.GetLocazioneDB() & "dbDASM" & txtPosINPGI.Text & Main.rifTipoRAI & ".mdb") Then
                     MessageBox.Show("Il dB dell'azienda risulta già presente.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
@@ -381,11 +379,11 @@ Public Class frmDatiAzienda
             Application.DoEvents()
             Call Main.Attesa("Elaborazione")
 
-            If Not Controlli() Then Exit Sub
             ' For a new employer frmCodiceAzienda is empty, so rifTipoRAI is always "C" there.
             If frmCodiceAzienda <> "0152" Then
                 Main.rifTipoRAI = "C"
             End If
+            If Not Controlli() Then Exit Sub
 
             If frmCodiceAzienda <> "" Then
                 frmCodContribuzione = 99

@@ -353,7 +353,7 @@ Public Class frmElencoAziende
 
             ' Copying a file onto itself raises an IOException, so the copy is skipped when the
             ' chosen file is already in the database folder.
-            If objOpenFile.FileName <> GetLocazioneDB() + fname Then
+            If Path.GetFullPath(objOpenFile.FileName) <> Path.GetFullPath(GetLocazioneDB() + fname) Then
                 File.Copy(objOpenFile.FileName, GetLocazioneDB() + fname, True)
             End If
 

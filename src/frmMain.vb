@@ -16,6 +16,15 @@ Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblAzienda.Text = Trim(rifRagSocAzienda) & "  [" & rifCodAzienda & "]"
         lblPeriodo.Text = "Periodo di denuncia: " & (rifUltimoMese & "").PadLeft(2, "0"c) & "/" & rifUltimoAnno
+
+        ' The Utility entries that frmElencoAziende disables, whether the period was opened or made by Nuova.
+        Dim objToolStrip As ToolStripMenuItem
+        objToolStrip = CType(MdiParent.MainMenuStrip.Items("UtilityToolStripMenuItem"), ToolStripMenuItem)
+        objToolStrip.DropDownItems("GeneraScioperoToolStripMenuItem").Enabled = True
+        objToolStrip.DropDownItems("RicalcoloConToolStripMenuItem").Enabled = True
+        objToolStrip.DropDownItems("AggiornaTabelleToolStripMenuItem").Enabled = True
+        objToolStrip.DropDownItems("SpostaNominativiToolStripMenuItem").Enabled = True
+        objToolStrip.DropDownItems("TabelleDiBaseToolStripMenuItem").Enabled = True
     End Sub
 
     ''' <summary>

@@ -47,8 +47,7 @@ Public Class frmPeriodo
     End Sub
 
     ''' <summary>
-    ''' Makes the period of row iRiga the current one: globals, MDI title, Utility entries that
-    ''' frmElencoAziende disables, then the main screen.
+    ''' Makes the period of row iRiga the current one: globals, MDI title, then the main screen.
     ''' </summary>
     Private Sub ApriPeriodo(ByVal iRiga As Integer)
         With tPeriodi.Rows(iRiga)
@@ -58,14 +57,6 @@ Public Class frmPeriodo
         End With
 
         MdiParent.Text = MdiParent.Tag & "     periodo: " & Main.rifUltimoMese.PadLeft(2, CChar("0")) & "/" & Main.rifUltimoAnno
-
-        Dim objToolStrip As ToolStripMenuItem
-        objToolStrip = CType(MdiParent.MainMenuStrip.Items("UtilityToolStripMenuItem"), ToolStripMenuItem)
-        objToolStrip.DropDownItems("GeneraScioperoToolStripMenuItem").Enabled = True
-        objToolStrip.DropDownItems("RicalcoloConToolStripMenuItem").Enabled = True
-        objToolStrip.DropDownItems("AggiornaTabelleToolStripMenuItem").Enabled = True
-        objToolStrip.DropDownItems("SpostaNominativiToolStripMenuItem").Enabled = True
-        objToolStrip.DropDownItems("TabelleDiBaseToolStripMenuItem").Enabled = True
 
         frmMain.Show()
         Me.Close()

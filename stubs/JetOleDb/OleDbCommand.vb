@@ -45,12 +45,13 @@ Namespace Global.System.Data.OleDb
             Dim cmd As New SqliteCommand(JetSql.Traduci(CommandText, Connection, lAlias), Connection.Sqlite)
             If Transaction IsNot Nothing Then cmd.Transaction = Transaction.Sqlite
             cmd.CommandTimeout = CommandTimeout
+            ' Jet stores a Boolean as -1 (True) or 0.
             For Each p As OleDbParameter In Parameters
-                cmd.Parameters.Add(New SqliteParameter() With {.Value = p.Value})
+                cmd.Parameters.Add(New SqliteParameter() With {.Value = If(TypeOf p.Value Is Boolean, CInt(p.Value), p.Value)})
             Next
             If SourceColumns IsNot Nothing AndAlso row IsNot Nothing Then
                 For Each sCol As String In SourceColumns
-                    cmd.Parameters.Add(New SqliteParameter() With {.Value = row(sCol)})
+                    cmd.Parameters.Add(New SqliteParameter() With {.Value = If(TypeOf row(sCol) Is Boolean, CInt(row(sCol)), row(sCol))})
                 Next
             End If
             Return cmd

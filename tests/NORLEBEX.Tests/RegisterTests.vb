@@ -24,7 +24,7 @@ Public Class RegisterTests
     End Function
 
     Private Shared Sub Chiudi()
-        Main.rifCodAzienda = ""
+        Main.rifCodAzienda = TestEnv.CodAvvio
         Using box As New MessageBoxAnswers()
             Forms.frmMDI.Close()
             Forms.frmMDI.Dispose()
@@ -111,16 +111,16 @@ Public Class RegisterTests
     <Fact>
     Public Sub ElencoAziende_OrdinaAllineaEAvvisaDelFileMancante()
         TestEnv.Reset()
-        TestEnv.NewCompany("0002", 2024, 5)
+        TestEnv.NewCompany("0002", 2023, 11)
         TestEnv.NewCompany("0001", 2024, 3)
         Avvio()
         Dim frm As frmElencoAziende = Forms.frmElencoAziende
         Dim lst As ListView = frm.lstElencoAziende
         Dim ColumnClick As MethodInfo = GetType(ListView).GetMethod("OnColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
         ColumnClick.Invoke(lst, {New ColumnClickEventArgs(2)})
-        Assert.Equal("0001", lst.Items(0).Text)
-        ColumnClick.Invoke(lst, {New ColumnClickEventArgs(2)})
         Assert.Equal("0002", lst.Items(0).Text)
+        ColumnClick.Invoke(lst, {New ColumnClickEventArgs(2)})
+        Assert.Equal("0001", lst.Items(0).Text)
 
         ' Allinea reads each file again: a new period of 0001, the file of 0002 gone.
         ManageDB.Query_Execute("INSERT INTO STORICO_AZ (Anno_Rif, Mese_Rif, flGP, flGS, Cod_Contribuzione, Cod_Contratto) VALUES (2024, 6, 0, -1, 99, 1)", "0001", True)
@@ -163,6 +163,13 @@ Public Class RegisterTests
         Assert.Equal("A", Leggi("SELECT * FROM AZIENDE", "").Rows(0)("tipoRAI"))
         Assert.Equal("04/2024", frm.lstElencoAziende.Items(0).SubItems(2).Text)
 
+        ' The archive already in the DB folder replaces itself: nothing is copied.
+        Using box As New MessageBoxAnswers(DialogResult.Yes), dlg As New RispostaFinestra("", DialogResult.Cancel)
+            frm.objOpenFile.FileName = Path.Combine(TestEnv.AppDir, "DB", "dbDASM0152A.mdb")
+            frm.cmdAggiungi.PerformClick()
+            Assert.Equal({"Azienda già presente nel registro. Procedere con la sostituzione?"}, box.Texts)
+        End Using
+
         ' The same archive under another company's name.
         Dim sAltro As String = Path.Combine(TestEnv.AppDir, "dbDASM0004C.mdb")
         File.Copy(sFuori, sAltro, True)
@@ -190,14 +197,25 @@ Public Class RegisterTests
         Assert.Equal(0, Leggi("SELECT * FROM AZIENDE", "").Rows.Count)
         Assert.Equal(0, Forms.frmElencoAziende.lstElencoAziende.Items.Count)
         Chiudi()
+
+        ' Right after start, the row of a missing archive: the failed backup is logged, the row goes.
+        ManageDB.Query_Execute("INSERT INTO AZIENDE (CodAzienda, RagioneSociale, UltimoMese, UltimoAnno, tipoRAI) VALUES ('0001', 'Azienda 0001', '03', '2024', 'C')", "", True)
+        Avvio()
+        Using box As New MessageBoxAnswers(DialogResult.Yes, DialogResult.Yes)
+            Forms.frmElencoAziende.cmdElimina.PerformClick()
+            Assert.Contains("Operazione effettuata correttamente", box.AllText())
+        End Using
+        Assert.Equal(0, Leggi("SELECT * FROM AZIENDE", "").Rows.Count)
+        Chiudi()
     End Sub
 
     <Fact>
     Public Sub Nuova_CreaLArchivioSoloConDatiCorretti()
         TestEnv.Reset()
+        ' Started on an empty register, whose list sets no rifTipoRAI; then 0001 is registered.
+        Avvio()
         TestEnv.NewCompany("0001", 2024, 3)
         Main.rifCodAzienda = "" : Main.rifTipoRAI = ""
-        Avvio()
         ' Without the template the list stays.
         Dim sTemplate As String = Path.Combine(TestEnv.AppDir, "Template", "dbNORLEBEXBase.mdb")
         File.Move(sTemplate, sTemplate & ".bak")
@@ -224,6 +242,8 @@ Public Class RegisterTests
         Assert.Contains("Cod. fiscale formalmente errato.", Salva("0005", "RSSMRA85T10A562A"))
         Assert.Contains("L'azienda risulta già presente nel registro.", Salva("0001", "RSSMRA85T10A562S"))
         Assert.False(File.Exists(Path.Combine(TestEnv.AppDir, "DB", "dbDASM0005C.mdb")))
+        File.Copy(sTemplate, Path.Combine(TestEnv.AppDir, "DB", "dbDASM0006C.mdb"))
+        Assert.Contains("Il dB dell'azienda risulta già presente.", Salva("0006", "RSSMRA85T10A562S"))
 
         Assert.Contains("Operazione effettuata correttamente", Salva("0005", "RSSMRA85T10A562S"))
         Assert.True(File.Exists(Path.Combine(TestEnv.AppDir, "DB", "dbDASM0005C.mdb")))
@@ -236,6 +256,9 @@ Public Class RegisterTests
         Assert.Equal(CLng(dt.Rows(0)("ID_Periodo")), Main.rifIDPeriodo)
         Assert.Equal("Nuova Srl", Leggi("SELECT Ragione_Sociale1 FROM AZIENDA", "0005").Rows(0)(0))
         Assert.Equal("0005", Main.rifCodAzienda)
+        ' Chiudi leads to the main screen, with the company's Utility items.
+        frm.cmdUscita.PerformClick()
+        Assert.True(Forms.frmMain.Visible And Forms.frmMDI.TabelleDiBaseToolStripMenuItem.Enabled)
         Chiudi()
     End Sub
 

@@ -14,6 +14,9 @@ Public Module TestEnv
     Private templateBase As Byte()
     Private registroVuoto As Byte()
 
+    ''' <summary>Main.rifCodAzienda as the program starts with it, read before any test opens a company.</summary>
+    Public ReadOnly CodAvvio As String = Main.rifCodAzienda
+
     ''' <summary>
     ''' The folder NORLEBEX.exe runs from (Generic.GetApplicationPath, as a native path). Under a test
     ''' runner that shadow-copies assemblies it is not the build output folder.
@@ -26,7 +29,7 @@ Public Module TestEnv
 
     ''' <summary>
     ''' Closes the main window, lays IniDasm.xml (five nodes, LocazioneDB empty), DB\ holding only a fresh registry, a fresh
-    ''' Template\dbNORLEBEXBase.mdb, and clears the rif* globals of Main.
+    ''' Template\dbNORLEBEXBase.mdb, and clears the rif* globals of Main (rifCodAzienda as at start).
     ''' </summary>
     Public Sub Reset()
         ' A main window left open by another test is closed, so that the next Show starts it afresh.
@@ -59,7 +62,7 @@ Public Module TestEnv
         Directory.CreateDirectory(sDB)
         File.WriteAllBytes(Path.Combine(sDB, NomeRegistro), registroVuoto)
 
-        Main.rifCodAzienda = ""
+        Main.rifCodAzienda = CodAvvio
         Main.rifRagSocAzienda = ""
         Main.rifUltimoMese = ""
         Main.rifUltimoAnno = ""

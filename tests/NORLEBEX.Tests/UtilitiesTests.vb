@@ -170,7 +170,7 @@ Public Class UtilitiesTests
         frm.Close()
 
         Dim dt As New DataTable
-        ManageDB.Query_Select("SELECT WCOMP.Compenso, WMESIC.Mese_Cop FROM ((DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente) INNER JOIN WCOMP ON WCOMP.id_Dipendente = DIPENDENTI.id_Dipendente AND WCOMP.ID_Periodo = STORICO_DIP.ID_Periodo) INNER JOIN WMESIC ON WMESIC.id_Compenso = WCOMP.id_Compenso WHERE DIPENDENTI.Cod_fiscale = 'RSSMRA80A01H501U'", "0002", dt)
+        ManageDB.Query_Select("SELECT WCOMP.Compenso, WMESIC.Mese_Cop FROM ((DIPENDENTI INNER JOIN STORICO_DIP ON DIPENDENTI.id_Dipendente = STORICO_DIP.id_Dipendente) INNER JOIN WCOMP ON WCOMP.id_Dipendente = DIPENDENTI.id_Dipendente AND WCOMP.ID_Periodo = STORICO_DIP.ID_Periodo) INNER JOIN WMESIC ON WMESIC.id_Compenso = WCOMP.id_Compenso WHERE DIPENDENTI.Cod_fiscale = 'RSSMRA80A01H501U' AND STORICO_DIP.Attivo = -1", "0002", dt)
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal(1000.0, CDbl(dt.Rows(0)("Compenso")))
         dt = New DataTable
@@ -183,7 +183,7 @@ Public Class UtilitiesTests
         TestEnv.Reset()
         TestEnv.NewCompany("0001", 2024, 3)
         Dim mdi As frmMDI = NORLEBEX.My.MyProject.Forms.frmMDI
-        ' Aperta un'azienda, frmPeriodo abilita la voce.
+        ' Aperta un'azienda, la Finestra Principale abilita la voce.
         mdi.AggiornaTabelleToolStripMenuItem.Enabled = True
         ManageDB.Query_Execute("DELETE * FROM TabWQUAL", "0001")
         Using box As New MessageBoxAnswers(DialogResult.Yes)
