@@ -730,8 +730,8 @@ Public Class Generic
             If Not Directory.Exists(path2Save) Then
                 Directory.CreateDirectory(path2Save) 'checkt ob das dir wo er die zip speichern soll auch vorhanden ist, wenn nicht wird das dir erstell 
             End If
+            Dim s
             Try
-                Dim s
                 ' path2Save is concatenated directly with name, so it must end with a path
                 ' separator.
                 s = New ZipOutputStream(File.Create(path2Save & name))
@@ -741,7 +741,7 @@ Public Class Generic
                 'Alle Verzeichnisse holen und gleich kontrollieren ob es ein rekursiver aufruf sein soll
                 'Wenn er in 2 gleichnamigen Verzeichnissen das selbe File hat, hatte das im oberen Verzeichnis zur folge das auch das falsche File hinzugefügt wurde 
                 'deshalb ist dies jetzt so intergriert das entweder alles oder nichts
-                basepath = path.Replace((New DirectoryInfo(path)).Name, String.Empty)
+                basepath = path.Remove(path.LastIndexOf((New DirectoryInfo(path)).Name), (New DirectoryInfo(path)).Name.Length)
                 If Right(basepath, 4) = "\\\\" Then
 
                     basepath = basepath.Replace("\\\\", "\\")
@@ -751,8 +751,9 @@ Public Class Generic
                 s.Finish()
                 s.Close()
             Catch ex As Exception
-                ' On any failure while writing, the partial zip is deleted, and the exception is
-                ' not rethrown.
+                ' On any failure while writing, the partial zip is closed and deleted, and the
+                ' exception is not rethrown.
+                If Not s Is Nothing Then s.Close()
                 File.Delete(path2Save & name)
             End Try
         Catch ex As Exception
@@ -811,12 +812,13 @@ Public Class Generic
     Public Shared Sub AddFolder(ByVal s As ZipOutputStream, ByVal file As String, ByVal crc As Crc32, ByVal basepath As String)
         Try
             Dim entry As ZipEntry
+            ' The final "/" makes the entry a folder, not an empty file.
             If basepath <> "" Then
-                entry = New ZipEntry(file.Replace(basepath, String.Empty).ToLower)
+                entry = New ZipEntry(file.Replace(basepath, String.Empty).ToLower & "/")
             Else
                 ' With an empty basepath, the full path is kept as the entry name, and its case is
                 ' not changed.
-                entry = New ZipEntry(file)
+                entry = New ZipEntry(file & "/")
             End If
 
             entry.DateTime = DateTime.Now

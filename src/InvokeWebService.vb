@@ -19,16 +19,19 @@ Friend Class InvokeWebService
             ByVal args() As Object, Optional ByVal UserName As String = "", Optional ByVal Password As String = "") As Object
 
         Try
-            Dim client As New System.Net.WebClient()
-            ' A user name of only spaces counts as blank, so no credentials are sent.
-            If RTrim(UserName) <> "" Then
-                'Network user for web service
-                client.Credentials = New System.Net.NetworkCredential(UserName, Password)
-            End If
-            ' "?wsdl" is appended, so the address must be the bare endpoint, e.g. "Service.asmx"
-            ' is read as "Service.asmx?wsdl".
-            Dim wsdlStream As Stream = client.OpenRead(webServiceAsmxUrl + "?wsdl") ' Connect to the web service and
-            Dim description As ServiceDescription = ServiceDescription.Read(wsdlStream) ' Read the WSDL file 
+            Dim description As ServiceDescription
+            Using client As New System.Net.WebClient()
+                ' A user name of only spaces counts as blank, so no credentials are sent.
+                If RTrim(UserName) <> "" Then
+                    'Network user for web service
+                    client.Credentials = New System.Net.NetworkCredential(UserName, Password)
+                End If
+                ' "?wsdl" is appended, so the address must be the bare endpoint, e.g. "Service.asmx"
+                ' is read as "Service.asmx?wsdl".
+                Using wsdlStream As Stream = client.OpenRead(webServiceAsmxUrl + "?wsdl") ' Connect to the web service and
+                    description = ServiceDescription.Read(wsdlStream) ' Read the WSDL file 
+                End Using
+            End Using
 
             Dim importer As New ServiceDescriptionImporter
             ' Only the SOAP 1.2 binding is imported.
@@ -86,9 +89,9 @@ Friend Class InvokeWebService
             End If
 
         Catch ex As Exception
-            ' Every failure ends here as Nothing, so callers cannot tell a failed step from a
-            ' method that returned Nothing.
-            Return Nothing
+            ' A failed step is passed on, so callers can tell it from a method that returned
+            ' Nothing.
+            Throw ex
         End Try
 
     End Function

@@ -279,7 +279,7 @@ Module Main
 
         Catch ex As Exception
             Call RegistraErrore(rifCodAzienda, "Main", "getNominativo", Err.Number, Err.Description)
-            Return False
+            Throw ex
         End Try
 
     End Function
@@ -303,7 +303,7 @@ Module Main
 
         Catch ex As Exception
             Call RegistraErrore(rifCodAzienda, "Main", "getCognomeNome", Err.Number, Err.Description)
-            Return False
+            Throw ex
         End Try
 
     End Function

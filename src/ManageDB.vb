@@ -332,8 +332,8 @@ Public Class ManageDB
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
             If MyConn.State <> ConnectionState.Closed Then MyConn.Close()
             ' Tmp still holds the index of the failing statement, so the log shows that
-            ' statement's text.
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans", Err.Number, Err.Description & " - " & sSQL(Tmp))
+            ' statement's text; past the array's end (a failed commit) it shows none.
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
             ''mi pare sia giusto creare ambulatorialmente
             ''l'indice. Forse  bisogna farlo in automatico ma per ora va bene così
             ''2010/05/10
@@ -407,7 +407,7 @@ Public Class ManageDB
         Catch ex As Exception
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
             If MyConn.State <> ConnectionState.Closed Then MyConn.Close()
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans_MDBPeriodo", Err.Number, Err.Description & " - " & sSQL(Tmp))
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans_MDBPeriodo", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
             Throw ex
 
         Finally
@@ -549,7 +549,7 @@ Public Class ManageDB
             Return True
         Catch ex As Exception
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Connection_Execute_Trans", Err.Number, Err.Description & " - " & sSQL(Tmp))
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Connection_Execute_Trans", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
             Throw ex
         End Try
     End Function

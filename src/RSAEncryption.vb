@@ -192,8 +192,8 @@ Public Class RSAEncryption
             Dim arTextBlockCipher As Byte()
 
             rsa = New RSACryptoServiceProvider()
-            ' DecodePrivateKey returns Nothing for a key it cannot parse, so rsa can be Nothing
-            ' here.
+            ' DecodePrivateKey returns Nothing for a key not in the PKCS#1 layout, so rsa can be
+            ' Nothing here.
             rsa = ReadPrivateKeyFromFile(strPrivateKey)
 
             'calcola la lunghezza del blocco da cifrare in base 64
@@ -292,8 +292,8 @@ Public Class RSAEncryption
     End Function
 
     ''' <summary>
-    ''' Parses a DER-encoded PKCS#1 RSAPrivateKey. Any unexpected structure or exception gives
-    ''' Nothing rather than an error.
+    ''' Parses a DER-encoded PKCS#1 RSAPrivateKey. An unexpected structure gives Nothing; an
+    ''' exception, such as a key cut short, is passed on.
     ''' </summary>
     Private Function DecodePrivateKey(ByVal privkey() As Byte) As RSACryptoServiceProvider
         ' --------- Set up stream to decode the asn.1 encoded RSA private key ------
@@ -369,7 +369,7 @@ Public Class RSAEncryption
             RSA.ImportParameters(RSAparams)
             Return RSA
         Catch ex As Exception
-            Return Nothing
+            Throw ex
         Finally
             binr.Close()
         End Try
@@ -461,15 +461,15 @@ Public Class RSAEncryption
     ''' In base64 mode it writes fixed-width lines. Otherwise it writes arResultByte unchanged.
     ''' </summary>
     Public Sub ScriviFileCriptato(ByVal sNomeFile As String, ByVal iLineLenght As Integer, ByVal sCryptString As System.Text.StringBuilder, Optional ByVal arResultByte As Byte() = Nothing, Optional ByVal bBase64 As Boolean = True, Optional ByVal sFirstLine As String = "")
+        Dim hFileCrypt As Integer
         Try
-            Dim hFileCrypt As Integer
             Dim s As String
             Dim i As Integer
             If bBase64 Then
                 hFileCrypt = FreeFile()
                 FileOpen(hFileCrypt, sNomeFile, OpenMode.Output, OpenAccess.Write, OpenShare.Shared)
-                ' sFirstLine must be at least iLineLenght characters or Substring throws. Longer
-                ' text is cut.
+                ' sFirstLine must be at least iLineLenght characters or Substring throws (the Catch
+                ' closes the file). Longer text is cut.
                 If sFirstLine <> "" Then PrintLine(hFileCrypt, sFirstLine.Substring(0, iLineLenght))
                 ' Each data line starts with a space, so one fewer data character keeps every line
                 ' at iLineLenght. Example: 100 gives 99; 172 characters make one full line plus 73
@@ -496,6 +496,7 @@ Public Class RSAEncryption
                 fileStream.Close()
             End If
         Catch ex As Exception
+            FileClose(hFileCrypt)
             Throw ex
         End Try
     End Sub
@@ -505,8 +506,8 @@ Public Class RSAEncryption
     ''' record go to sFileGarleria; that record and everything after go to sFileZalrovo.
     ''' </summary>
     Public Sub DividiFile(ByVal sFileAgenziaEntrate As String, ByVal iLineLenght As Integer, ByVal sFileGarleria As String, ByVal sFileZalrovo As String)
+        Dim hFileGarleria, hFileZalrovo, hFileAgenziaEntrate As Integer
         Try
-            Dim hFileGarleria, hFileZalrovo, hFileAgenziaEntrate As Integer
             Dim s As String
             Dim i, iRecordGARLERIA, iRecordZALROVO As Integer
             Dim bFirstFileGarleria As Boolean
@@ -584,6 +585,7 @@ Public Class RSAEncryption
             FileClose(hFileGarleria)
             FileClose(hFileZalrovo)
         Catch ex As Exception
+            FileClose(hFileAgenziaEntrate, hFileGarleria, hFileZalrovo)
             Throw ex
         End Try
     End Sub

@@ -23,7 +23,7 @@ Public Class Zip
 
             FileIn = New FileStream(origine, FileMode.Open, FileAccess.Read, FileShare.Read)
             ' The whole source file is held in memory.
-            ReDim ReadBytes(FileIn.Length)
+            ReDim ReadBytes(FileIn.Length - 1)
             Dim fLen = FileIn.Read(ReadBytes, 0, ReadBytes.Length)
             FileOut = New FileStream(Destinazione, FileMode.Create, FileAccess.Write)
             ' leaveOpen is True, so FileOut has to be closed separately.
@@ -57,7 +57,7 @@ Public Class Zip
 
         Try
             'Apriamo il file da decomprimere. 
-            FileIn = New FileStream(Origine, FileMode.Open)
+            FileIn = New FileStream(Origine, FileMode.Open, FileAccess.Read, FileShare.Read)
 
             'Aprendo il file in modalit? Stream, scalcoliamo la lunghezza 
             'della stringa originale. Prima li declariamo.
@@ -72,11 +72,10 @@ Public Class Zip
             Do While True
                 Dim BytesLetti = 0
                 Try
-                    ' A failed read ends the loop like end of data. Corrupt input therefore gives
-                    ' partial output instead of an exception.
+                    ' A failed read is passed on, so corrupt input writes no output file.
                     BytesLetti = StreamCompresso.Read(Blocco, 0, Blocco.Length)
                 Catch ex As Exception
-                    BytesLetti = 0
+                    Throw ex
                 End Try
 
                 If BytesLetti = 0 Then
@@ -93,7 +92,7 @@ Public Class Zip
             'volta, passare Direttamente lo StreamCompresso alla FileOut. 
             'Qui andiamo a creare fisicamente il file decompresso. 
             FileOut = New FileStream(Destinazione, FileMode.Create)
-            FileOut.Write(DatiLetti, 0, TotaleBytesletti - 1)
+            FileOut.Write(DatiLetti, 0, TotaleBytesletti)
             FileOut.Flush()
         Catch ex As Exception
             Throw ex

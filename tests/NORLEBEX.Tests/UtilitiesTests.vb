@@ -59,6 +59,9 @@ Public Class UtilitiesTests
 
         Dim sTesti As String = AvvioConServizio(Generic.GetAppVersion())
         Assert.DoesNotContain("CONTROLLO VERSIONE", sTesti)
+
+        ' Senza servizio la chiamata dà l'errore della rete, non Nothing.
+        Assert.ThrowsAny(Of WebException)(Function() InvokeWebService.CallWebService("http://portaleweb.example/DASM_WebService/UltimaVersioneDASM.asmx", "UltimaVersioneDASM", "GetLatestVersion", Nothing))
     End Sub
 
     <Fact>
@@ -111,6 +114,28 @@ Public Class UtilitiesTests
         Assert.Equal({lPeriodo}, dt.Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))).ToArray())
         ChiudiMDI()
         Directory.Delete(sPosta, True)
+    End Sub
+
+    <Fact>
+    Public Sub InviaSegnalazioni_ZipDiUnaCartellaConSottocartelleODiUnFileBloccato()
+        ' Una cartella che ha il nome della sua cartella madre, con una sottocartella.
+        Dim sBase As String = Path.Combine(Path.GetTempPath(), "norlebex-zip-" & Guid.NewGuid().ToString("N"))
+        Dim sCartella As String = Path.Combine(sBase, "dati", "dati")
+        Directory.CreateDirectory(Path.Combine(sCartella, "sotto"))
+        File.WriteAllText(Path.Combine(sCartella, "a.txt"), "a")
+        File.WriteAllText(Path.Combine(sCartella, "sotto", "b.txt"), "b")
+        Generic.ZipFolder(sCartella, sBase & Path.DirectorySeparatorChar, "completo", True)
+        Using zip As New ZipFile(Path.Combine(sBase, "completo.zip"))
+            Assert.Equal({"dati/a.txt", "dati/sotto/", "dati/sotto/b.txt"}, zip.Cast(Of ZipEntry).Select(Function(z) z.Name).ToArray())
+            Assert.True(zip.GetEntry("dati/sotto/").IsDirectory)
+        End Using
+
+        ' Un file che non si può leggere: lo zip a metà si chiude e si cancella.
+        Using bloccato As New FileStream(Path.Combine(sCartella, "a.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Generic.ZipFolder(sCartella, sBase & Path.DirectorySeparatorChar, "bloccato", False)
+        End Using
+        Assert.False(File.Exists(Path.Combine(sBase, "bloccato.zip")))
+        Directory.Delete(sBase, True)
     End Sub
 
     <Fact>
