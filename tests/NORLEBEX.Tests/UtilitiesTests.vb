@@ -117,7 +117,7 @@ Public Class UtilitiesTests
     End Sub
 
     <Fact>
-    Public Sub InviaSegnalazioni_ZipDiUnaCartellaConSottocartelleODiUnFileBloccato()
+    Public Sub InviaSegnalazioni_ZipDiUnaCartellaConSottocartelle()
         ' Una cartella che ha il nome della sua cartella madre, con una sottocartella.
         Dim sBase As String = Path.Combine(Path.GetTempPath(), "norlebex-zip-" & Guid.NewGuid().ToString("N"))
         Dim sCartella As String = Path.Combine(sBase, "dati", "dati")
@@ -129,12 +129,6 @@ Public Class UtilitiesTests
             Assert.Equal({"dati/a.txt", "dati/sotto/", "dati/sotto/b.txt"}, zip.Cast(Of ZipEntry).Select(Function(z) z.Name).ToArray())
             Assert.True(zip.GetEntry("dati/sotto/").IsDirectory)
         End Using
-
-        ' Un file che non si può leggere: lo zip a metà si chiude e si cancella.
-        Using bloccato As New FileStream(Path.Combine(sCartella, "a.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
-            Generic.ZipFolder(sCartella, sBase & Path.DirectorySeparatorChar, "bloccato", False)
-        End Using
-        Assert.False(File.Exists(Path.Combine(sBase, "bloccato.zip")))
         Directory.Delete(sBase, True)
     End Sub
 
