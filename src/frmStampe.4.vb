@@ -91,8 +91,9 @@ Partial Public Class frmStampe
 
             ' The loop finds where an employee and a pay record start and end by comparing each
             ' row with its neighbours. This only works because this ORDER BY keeps each employee's
-            ' rows, and each pay record's event rows, next to each other.
-            sSql &= " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione;"
+            ' rows (by id, also when two share a name), and each pay record's event rows, next to
+            ' each other.
+            sSql &= " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.id_Dipendente, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione;"
             Query_Select(sSql, rifCodAzienda, DtRis)
 
             ' Zero marks "no employee yet", so no separator is written before the first employee.
@@ -199,10 +200,9 @@ Partial Public Class frmStampe
                         sSegno = IIf(Row("Segno") = 1, "-", " ")
 
                         sTestoHtml.Append("<tr>")
-                        ' Space throws when given a negative count. A qualification description
-                        ' longer than 30 characters therefore ends the whole preview through the
-                        ' Catch block.
-                        sTestoHtml.Append("<td style='text-align: left; font-family: Arial; font-size: 10'>" + RTrim(Row("Des_Qualifica")) + Space(30 - Len(RTrim(Row("Des_Qualifica")))) + "</td>")
+                        ' The description is padded to 30 characters; a longer one is kept whole, and
+                        ' a code with no match in TAB_QUALIFICA (Null) prints an empty cell.
+                        sTestoHtml.Append("<td style='text-align: left; font-family: Arial; font-size: 10'>" + RTrim(Row("Des_Qualifica") & "").PadRight(30) + "</td>")
                         sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Row("Perc_pt") & "</td>")
                         sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Row("Perc_solid") & "</td>")
 
@@ -345,6 +345,7 @@ Partial Public Class frmStampe
                     Else
                         sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Row("Data_fine") & "</td>")
                     End If
+                    sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" + sSegno & Row("Qta") & "</td>")
 
                     sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" + sSegno + Format(CDbl("0" & Row("Ratei_13")), "N") + "</td>")
                     sTestoHtml.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" + sSegno + Format(CDbl("0" & Row("Ratei_ind_red")), "N") + "</td>")

@@ -102,9 +102,9 @@ Partial Public Class frmStampe
             End If
             ' The loop finds group breaks by comparing each row with the previous one. Sorting by
             ' agreement first means each agreement header is printed once. Sorting then by
-            ' surname, name, year and month keeps each journalist's month together. Changing this
+            ' surname, name, id, year and month keeps each journalist's month together. Changing this
             ' order would repeat headers and leave tables open or closed in the wrong place.
-            strsql = strsql & ") ORDER BY RETRIBUZIONI.idAccordo, DIPENDENTI.Cognome, DIPENDENTI.Nome, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, EVENTI.Data_inizio, RETRIBUZIONI.Riga_Retribuzione;"
+            strsql = strsql & ") ORDER BY RETRIBUZIONI.idAccordo, DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.id_Dipendente, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, EVENTI.Data_inizio, RETRIBUZIONI.Riga_Retribuzione;"
             ManageDB.Query_Select(strsql, rifCodAzienda, RecSet)
 
 
@@ -317,6 +317,11 @@ Partial Public Class frmStampe
                             strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(CDbl("0" & .Item("Int_Salariale")), "N") & "</td>")
                             TotIntSalariale = TotIntSalariale + .Item("Int_Salariale")
 
+                            ' The pay record holds no withholding or net amount, so those two cells
+                            ' stay empty and the ceiling and adjustment fall under their own headings.
+                            strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'></td>")
+                            strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'></td>")
+
                             Select Case .Item("Flag_Mass")
                                 Case "S"
                                     strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & "Superiore" & "</td>")
@@ -339,7 +344,6 @@ Partial Public Class frmStampe
                                 TotRettifica = TotRettifica - .Item("ConguaglioIS")
                             Else
                                 strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & "0,00" & "</td>")
-                                TotRettifica = 0
                             End If
 
                             strHTML.Append("</tr>")
@@ -465,8 +469,8 @@ Partial Public Class frmStampe
                     ' chiude la tabella delle retribuzioni
                     If NuovaRigaEventi Then
                         ' The pay table row opened for this block is closed after the last row,
-                        ' before a row with no pay record, or before a row of a different
-                        ' journalist.
+                        ' before a row with no pay record, or before a row that starts a new block
+                        ' (another journalist, agreement or month).
                         If j + 1 = RecSet.Rows.Count Then
                             strHTML.Append("</table>")
                             strHTML.Append("</td>")
@@ -477,7 +481,7 @@ Partial Public Class frmStampe
                                 strHTML.Append("</td>")
                                 strHTML.Append("</tr>")
                             Else
-                                If RecSet.Rows(j + 1).Item("Dipendenti.ID_Dipendente") <> CurrIDDip Then    ' Interrompe la tabella se finisce il giornalista
+                                If CurrIDDip <> RecSet.Rows(j + 1).Item("Dipendenti.ID_Dipendente") Or rivid <> RecSet.Rows(j + 1).Item("idAccordo") Or CurrentData <> (RecSet.Rows(j + 1).Item("Mese_comp") & RecSet.Rows(j + 1).Item("Anno_comp")) Then    ' Interrompe la tabella se inizia un nuovo blocco
                                     strHTML.Append("</table>")
                                     strHTML.Append("</td>")
                                     strHTML.Append("</tr>")
@@ -512,7 +516,7 @@ Partial Public Class frmStampe
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Integr. Salariale lorda....." & Format(CDbl("0" & TotIntSalariale), "N") & "</b></td></tr>")
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Trattenuta.................." & Format(CDbl("0" & TotApprovazione), "N") & "</b></td></tr>")
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Importo netto..............." & Format(CDbl("0" & TotIntegrazioneSalariale), "N") & "</b></td></tr>")
-            strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Rettifica..................." & Format(CDbl("0" & TotRettifica), "N") & "</b></td></tr>")
+            strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Rettifica..................." & Format(TotRettifica, "N") & "</b></td></tr>")
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Retribuzione persa.........." & Format(CDbl("0" & TotPersa), "N") & "</b></td></tr>")
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "TFR su Retribuzione persa..." & Format(CDbl("0" & TotTFRSuRetribuzionePersa), "N") & "</b></td></tr>")
             strHTML.Append("<tr><td style='text-align: left; font-family: Courier New; font-size: 12'>" & "<b>" & "Rivalutazione TFR..........." & Format(CDbl("0" & TotRivalutazione), "N") & "</b></td></tr>")

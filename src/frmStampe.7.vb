@@ -68,9 +68,9 @@ Partial Public Class frmStampe
                 strSQL = strSQL & " WHERE WRDip.tRec = 'C' "
             End If
 
-            ' Ordering by name, then period, keeps one person's rows together, which the person
-            ' grouping in the loop relies on.
-            strSQL = strSQL & " order by nominativo, WRDip.Periodo "
+            ' Ordering by name and id, then period, keeps one person's rows together (also when two
+            ' share a name), which the person grouping in the loop relies on.
+            strSQL = strSQL & " order by nominativo, DIPENDENTI.id_Dipendente, WRDip.Periodo "
 
             ' The WCOMP join only limits the rows to people with compensation records; it can
             ' repeat rows, and the Riga check below prints each Riga once.
@@ -147,11 +147,10 @@ Partial Public Class frmStampe
 
                         sTable.Append("<tr>")
                         sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'><b>" & TabellaTemp.Rows(numRec)("Periodo") & "</b></td>")
-                        ' Prefixing "0" turns an empty value into "0" and leaves a number's value
-                        ' unchanged, e.g. "0" & "12.5" gives "012.5", which is 12.5. "N" uses the
-                        ' current culture's separators and two decimals.
-                        sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(CDbl("0" & TabellaTemp.Rows(numRec)("Compenso")), "N") & "</td>")
-                        sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(CDbl("0" & TabellaTemp.Rows(numRec)("Imponibile")), "N") & "</td>")
+                        ' A Null amount prints as 0; a negative one (a correction) keeps its sign.
+                        ' "N" uses the current culture's separators and two decimals.
+                        sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(IIf(TabellaTemp.Rows(numRec).IsNull("Compenso"), 0, TabellaTemp.Rows(numRec)("Compenso")), "N") & "</td>")
+                        sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(IIf(TabellaTemp.Rows(numRec).IsNull("Imponibile"), 0, TabellaTemp.Rows(numRec)("Imponibile")), "N") & "</td>")
                         sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(TabellaTemp.Rows(numRec)("AliG"), "N") & "</td>")
                         sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(TabellaTemp.Rows(numRec)("AliA"), "N") & "</td>")
                         sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(TabellaTemp.Rows(numRec)("AliAggG"), "N") & "</td>")
@@ -242,8 +241,8 @@ Partial Public Class frmStampe
                     End If
                 End If
 
-                ' The inner table, opened only when bPrimaVolta is set, is closed when this is the
-                ' last row, when the next row has a null Riga, or when the next row belongs to
+                ' The inner table, opened only when bPrimaVolta is set, is closed once: when this is
+                ' the last row, when the next row has a null Riga, or when the next row belongs to
                 ' another person.
                 If bPrimaVolta = True Then
                     If numRec + 1 = TabellaTemp.Rows.Count Then
@@ -255,11 +254,13 @@ Partial Public Class frmStampe
                             sTable.Append("</table>")
                             sTable.Append("</td>")
                             sTable.Append("</tr>")
+                            bPrimaVolta = False
                         Else
                             If TabellaTemp.Rows(numRec + 1)("ID_Dipendente") <> IDDip Then
                                 sTable.Append("</table>")
                                 sTable.Append("</td>")
                                 sTable.Append("</tr>")
+                                bPrimaVolta = False
                             End If
                         End If
                     End If
