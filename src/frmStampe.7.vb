@@ -226,10 +226,10 @@ Partial Public Class frmStampe
                             End If
                             sTable.Append("<td style='text-align: left; width:80%; font-family: Arial; font-size: 10'></td>")
                             sTable.Append("<tr>")
-                            ' Any TipoImpiego other than "D" is shown as permanent. The "fine"
+                            ' Any TipoImpiego other than "D", or none, is shown as permanent. The "fine"
                             ' labels appear only when the date field is not empty; a null field
                             ' gives an empty string, so its label is left out.
-                            sContratti = IIf(TabellaGes.Rows(RigaGes)("TipoImpiego") = "D", "Tempo determinato:", "Tempo indeterminato:") _
+                            sContratti = IIf(TabellaGes.Rows(RigaGes)("TipoImpiego").ToString = "D", "Tempo determinato:", "Tempo indeterminato:") _
                                 & "   inizio  " & TabellaGes.Rows(RigaGes)("Data_inizio_c") & "   " _
                                 & IIf(TabellaGes.Rows(RigaGes)("Data_fine_c").ToString.Length > 0, "fine  ", "") & TabellaGes.Rows(RigaGes)("Data_fine_c") & "   " _
                                 & IIf(TabellaGes.Rows(RigaGes)("Data_fine_a").ToString.Length > 0, "fine anticipata  ", "") & TabellaGes.Rows(RigaGes)("Data_fine_a") & " " & TabellaGes.Rows(RigaGes)("Des_evento")
