@@ -117,6 +117,8 @@ Partial Public Class frmStampe
 
                     If Not .IsNull("Retribuzione_Rai") Then
                         StringaHTML.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Retribuzione_Rai"), "N") & "</td>")
+                    Else
+                        StringaHTML.Append("<td style='text-align: right; font-family: Arial; font-size: 12'></td>")
                     End If
 
                     If Not .IsNull("Contr_infortuni_Rai") Then
@@ -242,6 +244,8 @@ Partial Public Class frmStampe
                     StringaHTML.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Fondo_perequativo"), "N") & "</td>")
                     If Not .IsNull("Retribuzione_Rai") Then
                         StringaHTML.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Retribuzione_Rai"), "N") & "</td>")
+                    Else
+                        StringaHTML.Append("<td style='text-align: right; font-family: Arial; font-size: 12'></td>")
                     End If
 
                     If Not .IsNull("Fondo_perequativo_Rai") Then

@@ -276,11 +276,11 @@ Partial Public Class frmStampe
             sb.Append("</td>")
             sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 20%'>" & IIf(row("Sesso") = "M", "nato a", "nata a"))
             sb.Append("</td>")
-            sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 40%'><b>" & row("LuogoNasc") & " (" & row("ProvNasc") & ")</b>")
+            sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 40%'><b>" & row("Loc_nascita") & " (" & row("Prov_nascita") & ")</b>")
             sb.Append("</td>")
             sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 7%'>il")
             sb.Append("</td>")
-            sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 30%'><b>" & row("DataNasc") & "</b>")
+            sb.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18; width: 30%'><b>" & row("Data_nascita") & "</b>")
             sb.Append("</td>")
             sb.Append("</tr>")
             sb.Append("</table></html>")
@@ -491,7 +491,7 @@ Partial Public Class frmStampe
             sb.Append("</table></html>")
             ' The page break is placed after the list of conditions. This makes the applicant's
             ' declarations start on a new printed page.
-            sb.Append("<d style= 'page-break-after: always'>&nbsp;</d>")
+            sb.Append("<div style= 'page-break-after: always'>&nbsp;</div>")
             sb.Append("<tr><td><br /></td></tr>")
             sb.Append("<tr><td><br /></td></tr>")
             sb.Append("<html><title></title><table style='width: 100%; text-align: right' cellpadding='2'>")

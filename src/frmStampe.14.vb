@@ -61,12 +61,12 @@ Partial Public Class frmStampe
             StrSQL = "SELECT Nome + ' ' + Cognome as Nominativo, " &
                 "Loc_nascita + ' (' + Prov_nascita + ')' as LuogoNascita,  "
             ' Imponibile is the stored TotaleImponibile for this period and employee plus the sum
-            ' of this period's retribuzioni whose Anno_Comp is rifUltimoAnno. In SQL, if either
-            ' subquery yields NULL, the whole sum is NULL.
+            ' of this period's retribuzioni whose Anno_Comp is rifUltimoAnno. A missing history
+            ' row or no pay rows of that year counts as 0, so the sum is never NULL.
             StrSQL = StrSQL & " Data_nascita, Cod_fiscale, Sesso, Eventi.Data_fine " &
-                    " ,((select TotaleImponibile FROM Storico_Dip where " &
+                    " ,((select IIf(Sum(TotaleImponibile) Is Null, 0, Sum(TotaleImponibile)) FROM Storico_Dip where " &
                     " Storico_Dip.id_periodo=retribuzioni.id_periodo and storico_dip.id_dipendente=dipendenti.id_dipendente)  + " &
-                    " (select sum(retribuzioni.retribuzione) FROM retribuzioni where " &
+                    " (select IIf(sum(retribuzioni.retribuzione) Is Null, 0, sum(retribuzioni.retribuzione)) FROM retribuzioni where " &
                     " retribuzioni.id_periodo=" & rifIDPeriodo & " and id_dipendente=" & IdDipendente & " and "
             StrSQL = StrSQL & " Anno_Comp=" & rifUltimoAnno & ")) as Imponibile "
             StrSQL = StrSQL & " ,(select Imponibile_Annuo FROM TAB_L43892 where Anno_rif=" & rifUltimoAnno & ") as ImponibileAnnuo "
@@ -322,6 +322,7 @@ Partial Public Class frmStampe
                 WBAnteprima.ShowPrintPreviewDialog()
             End If
         Catch ex As Exception
+            Attesa("")
             Generic.RegistraErrore(Main.rifCodAzienda, Me.Name, "cmdStampa_Click", Err.Number, Err.Description)
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Syneza.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Stop)
         End Try
@@ -459,11 +460,13 @@ Partial Public Class frmStampe
 
         '3° trasformo l'htm in pdf
         objPDF = New PDF
-        ' If the conversion throws, the delete is skipped and the exception passes to the caller's
-        ' handler.
-        objPDF.ConvertHTMLtoPDF(sPath & sNomeFileHTML, sFilePDFName, getTitoloStampa)
-
-        File.Delete(sPath & sNomeFileHTML)
+        ' If the conversion throws, the temporary file is still deleted and the exception passes
+        ' to the caller's handler.
+        Try
+            objPDF.ConvertHTMLtoPDF(sPath & sNomeFileHTML, sFilePDFName, getTitoloStampa)
+        Finally
+            File.Delete(sPath & sNomeFileHTML)
+        End Try
 
         ' Any failure while opening the PDF in its viewer is ignored, so the PDF is still counted
         ' as generated. bApriPDF defaults to False.

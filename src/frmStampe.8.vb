@@ -89,7 +89,7 @@ Partial Public Class frmStampe
 
             ' The breaks in the loop depend on this order. Changing it can split one employee's or
             ' one pay record's rows apart.
-            sStringaSql = sStringaSql & " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione;"
+            sStringaSql = sStringaSql & " ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.id_Dipendente, RETRIBUZIONI.Anno_comp, RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione;"
 
             Call ManageDB.Query_Select(sStringaSql, rifCodAzienda, RstRet)
 

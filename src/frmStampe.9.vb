@@ -97,8 +97,6 @@ Partial Public Class frmStampe
 
             sb.Append("<tr><td><br /></td></tr>")
 
-            sb.Append("</table></html>")
-
             Dim strComunicazioneInps As String = ""
             strComunicazioneInps = "I codici di cui sopra sono riferiti al mod. F24 Accise." & " " & _
                 "Per i pagamenti con F24 EP (Enti Pubblici) consultare circolare" & " " & _
@@ -108,6 +106,8 @@ Partial Public Class frmStampe
             sb.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>" & strComunicazioneInps)
             sb.Append("</td>")
             sb.Append("</tr>")
+
+            sb.Append("</table></html>")
 
             ' DocumentText is set only after the whole page is built. Any failure above leaves
             ' whatever the browser showed before.
@@ -448,6 +448,8 @@ Partial Public Class frmStampe
                     sb.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Contributo190"), "N") & "</td>")
                     If Not .IsNull("Contributo190_Rai") Then
                         sb.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Contributo190_Rai"), "N") & "</td>")
+                    Else
+                        sb.Append("<td style='text-align: right; font-family: Arial; font-size: 12'></td>")
                     End If
                     If Not .IsNull("Sgravio190_dal") Then
                         sb.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & Format(.Item("Sgravio190_dal"), "") & "</td>")
