@@ -19,6 +19,8 @@ Public Class frmExport
             Try
                 If System.IO.File.Exists(GetApplicationPath() & "IniDasm.xml") Then
                     InvalidFileIni = IsInvalidFileIni()
+                Else
+                    InvalidFileIni = True
                 End If
             Catch ExIni As Exception
             Finally
@@ -51,7 +53,8 @@ Public Class frmExport
 
             txtNomeFile.Text = "Dasm" & Main.rifCodAzienda & MonthName(CInt(rifUltimoMese)) & rifUltimoAnno
 
-            ' Only company code "0152" gets a suffix, and only for rifTipoRAI A, C or R.
+            ' Only company code "0152" gets a suffix, and only for rifTipoRAI A, C or R; the name is
+            ' then cut to the 26 characters that Avvia allows.
             If Main.rifCodAzienda = "0152" Then
                 If Main.rifTipoRAI = "A" Then
                     txtNomeFile.Text &= "arretrati"
@@ -60,6 +63,7 @@ Public Class frmExport
                 ElseIf Main.rifTipoRAI = "R" Then
                     txtNomeFile.Text &= "regolariz"
                 End If
+                txtNomeFile.Text = Strings.Left(txtNomeFile.Text, 26)
             End If
 
             txtCartella.Text = GetPercorsoExport()
@@ -111,16 +115,17 @@ Public Class frmExport
 
         Try
 
-            ' Stored without extension; ".DMI" is appended only for these existence checks.
+            ' Stored without extension; ".dmi" (the main file's spelling) and ".DMI" are appended only
+            ' for these existence checks.
             Percorso = txtCartella.Text & "\" & txtNomeFile.Text
             PercorsoINPGI = txtCartella.Text & "\" & txtNomeFile.Text & "INPGI"
             PercorsoCASAGIT = txtCartella.Text & "\" & txtNomeFile.Text & "CASAGIT"
 
             ' Only the main file asks before overwriting, and No is the default button; declining
             ' leaves rifFileExport empty.
-            If System.IO.File.Exists(Percorso & ".DMI") Then
+            If System.IO.File.Exists(Percorso & ".dmi") Then
                 If MessageBox.Show("Il file risulta già presente. Si desidera sovrascriverlo?", "NORLEBEX", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
-                    System.IO.File.Delete(Percorso & ".DMI")
+                    System.IO.File.Delete(Percorso & ".dmi")
                 Else
                     Exit Sub
                 End If

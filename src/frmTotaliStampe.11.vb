@@ -63,6 +63,7 @@ Partial Public Class frmTotaliStampe
         Catch ex As Exception
             Generic.RegistraErrore(rifCodAzienda, Me.Name, "Scrivi", Err.Number, Err.Description)
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Syneza.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Scrivi = False
         End Try
 
     End Function

@@ -155,7 +155,7 @@ Partial Public Class frmTotaliStampe
             RegistraErrore(rifCodAzienda, Me.Name, "Scrivi F24_GS", Err.Number, Err.Description)
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Syneza.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            If objConnection.State <> ConnectionState.Closed And blnCloseConnection Then objConnection.Close()
+            If blnCloseConnection AndAlso objConnection.State <> ConnectionState.Closed Then objConnection.Close()
         End Try
 
 

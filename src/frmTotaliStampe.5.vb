@@ -61,7 +61,7 @@ Partial Public Class frmTotaliStampe
                 ' "C:\Out\DittaINPGI.DMI".
                 sr = New StreamWriter(rifFileExport & "INPGI.DMI")
 
-                EsportaGS()
+                If EsportaGS() = 0 Then bOkEsporta = False
                 ' On failure the writer is closed, but the partial INPGI.DMI stays on disk.
                 If bOkEsporta = False Then
                     sr.Close()
@@ -131,8 +131,7 @@ Partial Public Class frmTotaliStampe
                 sFNCrypt = ""
                 ' RenameFile takes a bare name and keeps the folder of sCriptato. For example,
                 ' "C:\Out\Ditta" gives "C:\Out\Ditta.dmi". It throws if that file already exists,
-                ' so a repeated export reaches the Crypt RSA Catch, and all the cleanup below is
-                ' skipped.
+                ' so frmExport asks to delete it before a repeated export.
                 FileIO.FileSystem.RenameFile(sCriptato, sFinalFileName & ".dmi")
 
                 Try
@@ -149,7 +148,7 @@ Partial Public Class frmTotaliStampe
                         End If
                         ' Any exception thrown by PreparaOrganiCollegialiINPGI, including the one
                         ' it rethrows after its own error box, lands in the cleanup Catch below.
-                        ' It is only logged there, and the success message still appears.
+                        ' It is logged there, and the success message is not shown.
                         PreparaOrganiCollegialiINPGI(rifFileExport & "INPGI.DMI")
                     End If
 
@@ -178,10 +177,12 @@ Partial Public Class frmTotaliStampe
 
                 Catch exx As Exception
                     RegistraErrore(rifCodAzienda, Name, "cmdEsporta_Click - Cancellazione File Dopo Crypt RSA", Err().Number, Err().Description)
+                    bOkEsporta = False
 
                 End Try
-                ' The nested Try above means this is reached even when cleanup failed.
-                MessageBox.Show("La procedura di export è terminata correttamente.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                ' The nested Try above means this is reached even when cleanup failed, so the flag
+                ' decides.
+                If bOkEsporta Then MessageBox.Show("La procedura di export è terminata correttamente.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
 
             Catch ex As Exception
@@ -367,7 +368,8 @@ Partial Public Class frmTotaliStampe
             sCodTipoRecord = sCodTipoRecord & Strings.Right(Format(Now(), "yyyyMMddHHmmss"), 6)
             ' This reuses the form's sr field. The INPGI.DMI writer was already closed before this
             ' call.
-            sr = New StreamWriter(GetPercorsoExport() & "\" & sCodTipoRecord)
+            Dim sFileTrasmissione As String = GetPercorsoExport() & "\" & sCodTipoRecord
+            sr = New StreamWriter(sFileTrasmissione)
 
             '------------------INTESTAZIONE ALLEGATO TRASMISSIONE
             sCodTipoRecord = "A              IPGI1  " & sCodFiscDatore & "     16"
@@ -399,14 +401,14 @@ Partial Public Class frmTotaliStampe
                         If Len(sLine) <> 170 Then
                             sMsg = "Lunghezza della riga non valida"
                             MessageBox.Show(sMsg, "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                            Exit Sub
+                            Exit While
                         End If
 
                         If i = 2 Then
                             If Mid(sLine, 20, 4) <> "0996" And Mid(sLine, 20, 4) <> "A377" Then
                                 sMsg = "Codice Azienda diverso da 0996 e A377"
                                 MessageBox.Show(sMsg, "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                                Exit Sub
+                                Exit While
                             End If
                         End If
 
@@ -414,7 +416,7 @@ Partial Public Class frmTotaliStampe
                             If Mid(sLine, 148, 4) <> rifUltimoAnno Then
                                 sMsg = "Anno di riferimento non valido"
                                 MessageBox.Show(sMsg, "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                                Exit Sub
+                                Exit While
                             End If
 
                             ' A non-numeric month makes CInt throw. The Catch below then closes
@@ -422,7 +424,7 @@ Partial Public Class frmTotaliStampe
                             If CInt(Mid(sLine, 152, 2)) <> CInt(rifUltimoMese) Then
                                 sMsg = "Mese di riferimento non valido"
                                 MessageBox.Show(sMsg, "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                                Exit Sub
+                                Exit While
                             End If
                         End If
 
@@ -442,8 +444,12 @@ Partial Public Class frmTotaliStampe
                     Throw ex
                 End Try
             End While
-            If sMsg = "" Then
-                sr.Close()
+            sr.Close()
+            ' A line that failed a check leaves no partial transmission file, and the export is not
+            ' reported as done.
+            If sMsg <> "" Then
+                File.Delete(sFileTrasmissione)
+                bOkEsporta = False
             End If
 
             FileClose(FF)
@@ -455,6 +461,7 @@ Partial Public Class frmTotaliStampe
 
         Catch ex As Exception
             FileClose(FF)
+            sr.Close()
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Syneza.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Throw ex
         End Try

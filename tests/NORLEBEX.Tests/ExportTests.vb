@@ -13,6 +13,40 @@ Public Class ExportTests
     End Function
 
     <Fact>
+    Public Sub Esporta_NomeProposto0152EntroI26Caratteri()
+        TestEnv.Reset()
+        TestEnv.NewCompany("0152", 2024, 9)
+        CartellaExport()
+        Using box As New MessageBoxAnswers(), modali As New FinestreModali()
+            modali.Su("frmExport", Sub(f)
+                                       CType(f, frmExport).cmdAvvia.PerformClick()
+                                       f.Close()
+                                   End Sub)
+            NORLEBEX.My.MyProject.Forms.frmExport.ShowDialog()
+            Assert.Empty(box.Texts)
+        End Using
+        ' "normale" of a run in September is cut to the 26 characters the name allows.
+        Assert.EndsWith("\Dasm0152" & MonthName(9) & "2024norma", Main.rifFileExport)
+    End Sub
+
+    <Fact>
+    Public Sub Esporta_RipetutaConLoStessoNome_ChiedeESovrascrive()
+        PrintsTests.PreparaCompensi("0001")
+        Dim sExport As String = CartellaExport()
+        Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
+        Using box As New MessageBoxAnswers(DialogResult.OK, DialogResult.Yes), modali As New FinestreModali()
+            modali.Su("frmExport", Sub(f) CType(f, frmExport).cmdAvvia.PerformClick())
+            frm.Show()
+            frm.cmdEsporta.PerformClick()
+            frm.cmdEsporta.PerformClick()
+            frm.Close()
+            Assert.Equal({"La procedura di export è terminata correttamente.", "Il file risulta già presente. Si desidera sovrascriverlo?",
+                          "La procedura di export è terminata correttamente."}, box.Texts.ToArray())
+        End Using
+        Assert.Equal({"Dasm0001" & MonthName(3) & "2024.dmi"}, Directory.GetFiles(sExport).Select(Function(f) Path.GetFileName(f)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Esporta_FermataDalleAnomalie_ElencoEStampa()
         PrintsTests.PreparaCompensi("0001")
         ' ROSSI's pay record without months worked (check 1), VERDI's fixed-term contract without end (check 9).
