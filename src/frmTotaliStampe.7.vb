@@ -127,11 +127,11 @@ Partial Public Class frmTotaliStampe
                     End If
 
                     'RECORD DA 100 A 199 - DATI FORMALI AZIENDA
-                    sMsg = "102" & rsDip.Rows(0)("Indirizzo").ToString().PadRight(30, " "c) & rsDip.Rows(0)("Cap").ToString().PadLeft(5, "0"c) & rsDip.Rows(0)("Localita").ToString().PadRight(25, " "c)
-                    ' PadRight and PadLeft only pad, so a value longer than its width is written
-                    ' whole and moves every later field. Cap is zero-filled on the left to five
+                    sMsg = "102" & Strings.Left(rsDip.Rows(0)("Indirizzo").ToString().PadRight(30, " "c), 30) & rsDip.Rows(0)("Cap").ToString().PadLeft(5, "0"c) & Strings.Left(rsDip.Rows(0)("Localita").ToString().PadRight(25, " "c), 25)
+                    ' Text fields are padded and then cut to their width, so a longer value does
+                    ' not move the later fields. Cap is zero-filled on the left to five
                     ' characters.
-                    sMsg = sMsg & rsDip.Rows(0)("Provincia").ToString().PadRight(2, " "c) & rsDip.Rows(0)("referente_azienda").ToString().PadRight(30, " "c) & rsDip.Rows(0)("Prefisso").ToString().PadLeft(4, " "c) & rsDip.Rows(0)("Telefono").ToString().PadRight(9, " "c)
+                    sMsg = sMsg & rsDip.Rows(0)("Provincia").ToString().PadRight(2, " "c) & Strings.Left(rsDip.Rows(0)("referente_azienda").ToString().PadRight(30, " "c), 30) & rsDip.Rows(0)("Prefisso").ToString().PadLeft(4, " "c) & Strings.Left(rsDip.Rows(0)("Telefono").ToString().PadRight(9, " "c), 9)
                     sMsg = sMsg & Space(33)
 
                     If getAscii126(sMsg, "") Then
@@ -234,20 +234,20 @@ Partial Public Class frmTotaliStampe
                             sMsg = "3" & zPad(rsRecord.Rows(J)("riga"), 2) & CodiceFiscale & sNumDipendente & Strings.Right(rsRecord.Rows(J)("Periodo"), 4) & Strings.Left(rsRecord.Rows(J)("Periodo"), 2)
                             ' Amounts are multiplied by 100 before zPad, so 1234.56 is written
                             ' from 123456.
-                            sMsg = sMsg & zPad(rsRecord.Rows(J)("Cod_qualifica"), 4) & zPad(CDbl(rsRecord.Rows(J)("Compenso") * 100), 9) & zPad(CDbl(rsRecord.Rows(J)("Imponibile") * 100), 9)
+                            sMsg = sMsg & zPad(rsRecord.Rows(J)("Cod_qualifica"), 4) & zPad(CLng(rsRecord.Rows(J)("Compenso") * 100), 9) & zPad(CLng(rsRecord.Rows(J)("Imponibile") * 100), 9)
                             ' Insured rows write the ASS pair, two nine-digit zero fields and flag
                             ' "1". The others write the NAS and AGG pairs and flag "0", so later
                             ' fields keep the same position.
                             If rsRecord.Rows(J)("Assicurato") = -1 Then
-                                sMsg = sMsg & zPad(CDbl(rsRecord.Rows(J)("vALASS_D") * 100), 9) & zPad(CDbl(rsRecord.Rows(J)("vALASS_A") * 100), 9) & "000000000" & "000000000" & "1"
+                                sMsg = sMsg & zPad(CLng(rsRecord.Rows(J)("vALASS_D") * 100), 9) & zPad(CLng(rsRecord.Rows(J)("vALASS_A") * 100), 9) & "000000000" & "000000000" & "1"
                             Else
-                                sMsg = sMsg & zPad(CDbl(rsRecord.Rows(J)("vALNAS_D") * 100), 9) & zPad(CDbl(rsRecord.Rows(J)("vALNAS_A") * 100), 9) & zPad(CDbl(rsRecord.Rows(J)("vALAGG_D") * 100), 9) & zPad(CDbl(rsRecord.Rows(J)("vALAGG_A") * 100), 9) & "0"
+                                sMsg = sMsg & zPad(CLng(rsRecord.Rows(J)("vALNAS_D") * 100), 9) & zPad(CLng(rsRecord.Rows(J)("vALNAS_A") * 100), 9) & zPad(CLng(rsRecord.Rows(J)("vALAGG_D") * 100), 9) & zPad(CLng(rsRecord.Rows(J)("vALAGG_A") * 100), 9) & "0"
                             End If
 
                             sMsg = sMsg & zPad(rsRecord.Rows(J)("Cod_arp"), 3) & zPad(rsRecord.Rows(J)("nMesi"), 4)
                             sMsg = sMsg & "0"
                             sMsg = sMsg & zPad(rsRecord.Rows(J)("m_Infortuni"), 2)
-                            sMsg = sMsg & zPad(CDbl(rsRecord.Rows(J)("c_Infortuni") * 100), 9)
+                            sMsg = sMsg & zPad(CLng(rsRecord.Rows(J)("c_Infortuni") * 100), 9)
                             ' Left(..., 141) forces exactly 141 characters: short records are
                             ' padded with spaces, longer ones are cut.
                             sMsg = Strings.Left(sMsg & Space(126), 141)
@@ -364,7 +364,7 @@ Partial Public Class frmTotaliStampe
                     End If
                     ' Right(..., 12) keeps the last 12 characters, so 1500.5 gives "000000150050";
                     ' a value with more than 12 digits loses its leading digits.
-                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & (totCompensi * 100), 12)
+                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & CLng(totCompensi * 100), 12)
                     rsMesi.Clear()
 
                     sSQL = "SELECT DISTINCTROW WRDip.Cod_fiscale "
@@ -383,7 +383,7 @@ Partial Public Class frmTotaliStampe
                     Else
                         totCompensi = rsMesi.Rows(0)("Somma")
                     End If
-                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & (totCompensi * 100), 12)
+                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & CLng(totCompensi * 100), 12)
                     rsMesi.Clear()
 
                     sSQL = "SELECT DISTINCTROW WRDip.Cod_fiscale "
@@ -402,7 +402,7 @@ Partial Public Class frmTotaliStampe
                     Else
                         totCompensi = rsMesi.Rows(0)("Somma")
                     End If
-                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & (totCompensi * 100), 12)
+                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & CLng(totCompensi * 100), 12)
                     rsMesi.Clear()
                     sSQL = "SELECT DISTINCTROW WRDip.Cod_fiscale "
                     sSQL = sSQL & "From WRDip "
@@ -422,7 +422,7 @@ Partial Public Class frmTotaliStampe
                     Else
                         totCompensi = rsMesi.Rows(0)("Somma")
                     End If
-                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & (totCompensi * 100), 12)
+                    sMsg = sMsg & Strings.Right(strReplica("0", 12) & CLng(totCompensi * 100), 12)
 
                     sMsg = sMsg & Space(54)
                     If Not Scrivi(sMsg, Strings.Right(sPeriodoCompPrec, 4), Strings.Left(sPeriodoCompPrec, 2), iTipoInvio, " ", " ", "GS", NumDipendente) Then

@@ -241,7 +241,7 @@ Partial Public Class frmTotaliStampe
             sSQL = sSQL & "WHERE (((RETRIBUZIONI.ID_Periodo)=" & rifIDPeriodo & ") AND ((RETRIBUZIONI.flDenCasagit) = -1 )) "
             ' This order keeps each employee's rows together, so a change of Cod_fiscale starts a
             ' new employee block. Within the block, pay lines follow competence order.
-            sSQL = sSQL & "ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, RETRIBUZIONI.Anno_comp,RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione"
+            sSQL = sSQL & "ORDER BY DIPENDENTI.Cognome, DIPENDENTI.Nome, DIPENDENTI.Cod_fiscale, RETRIBUZIONI.Anno_comp,RETRIBUZIONI.Mese_comp, RETRIBUZIONI.Riga_Retribuzione"
 
             Query_Select(sSQL, rifCodAzienda, DtTSelRetrib)
 
@@ -335,7 +335,7 @@ Partial Public Class frmTotaliStampe
                     sTmp &= lPad(DtTSelRetrib.Rows(i).Item("Anno_paga"), 4)
                     sTmp &= zPad(DtTSelRetrib.Rows(i).Item("Mese_paga"), 2)
                     sTmp &= sMeseCDA 'Mensilita retributiva
-                    sTmp &= zPad(CLng(DtTSelRetrib.Rows(i).Item("Retribuzione")) * 100, 11)
+                    sTmp &= zPad(CLng(DtTSelRetrib.Rows(i).Item("Retribuzione") * 100), 11)
 
                     ' A pay line of an earlier competence month is marked "A", or "P" when flRettP
                     ' is set. A current-month line gets a blank.
@@ -424,25 +424,25 @@ Partial Public Class frmTotaliStampe
                         sRateo13 = strReplica("0", 9)
                     Else
                         ' This amount is also converted to cents, with a 9-digit width.
-                        sRateo13 = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ratei_13")) * 100, 9)
+                        sRateo13 = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ratei_13") * 100), 9)
                     End If
 
                     If DtTSelRetrib.Rows(i).IsNull("Ratei_ind_red") = True Then
                         sRateoIndRed = strReplica("0", 9)
                     Else
-                        sRateoIndRed = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ratei_ind_red")) * 100, 9)
+                        sRateoIndRed = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ratei_ind_red") * 100), 9)
                     End If
 
                     If DtTSelRetrib.Rows(i).IsNull("Comp_fine_rapp") = True Then
                         sCompFR = strReplica("0", 9)
                     Else
-                        sCompFR = zPad(CLng(DtTSelRetrib.Rows(i).Item("Comp_fine_rapp")) * 100, 9)
+                        sCompFR = zPad(CLng(DtTSelRetrib.Rows(i).Item("Comp_fine_rapp") * 100), 9)
                     End If
 
                     If DtTSelRetrib.Rows(i).IsNull("Ind_mancato_pre") = True Then
                         sRateoPreav = strReplica("0", 9)
                     Else
-                        sRateoPreav = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ind_mancato_pre")) * 100, 9)
+                        sRateoPreav = zPad(CLng(DtTSelRetrib.Rows(i).Item("Ind_mancato_pre") * 100), 9)
                     End If
 
                     If DtTSelRetrib.Rows(i).IsNull("Preavviso_dal") = True Then
@@ -474,7 +474,7 @@ Partial Public Class frmTotaliStampe
                     If DtTSelRetrib.Rows(i).IsNull("Retr_figurativa") = True Then
                         sRetrFig = strReplica("0", 9)
                     Else
-                        sRetrFig = zPad(CLng(DtTSelRetrib.Rows(i).Item("Retr_figurativa")) * 100, 9)
+                        sRetrFig = zPad(CLng(DtTSelRetrib.Rows(i).Item("Retr_figurativa") * 100), 9)
                     End If
 
                     If DtTSelRetrib.Rows(i).IsNull("Ore_evento") = True Then

@@ -315,6 +315,17 @@ Partial Public Class frmTotaliStampe
 
                         intIndice += 1
                         strRigaMesiDip = ""
+                        ' Only the first line carries the payment and contribution totals; the
+                        ' lines after it write them as zero.
+                        dblT1 = 0
+                        dblT2 = 0
+                        dblT3 = 0
+                        dblTI1 = 0
+                        dblTI2 = 0
+                        dblTI3 = 0
+                        dblT = 0
+                        dblTI = 0
+                        dblCi = 0
                     Next
                 ElseIf tbMesiC.Rows.Count >= 1 Then
                     For idxA_Mesi = 0 To tbMesiC.Rows.Count - 1
