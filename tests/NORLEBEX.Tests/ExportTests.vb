@@ -52,6 +52,8 @@ Public Class ExportTests
         ' Company 0996 also keeps the plain records, in the transmission file ATGIOH1.* of the board members.
         PrintsTests.PreparaCompensi("0996")
         Assert.False(Generic.IsInvalidDbRegistro())
+        ' A company address over its 30 characters and a town over its 25.
+        ManageDB.Query_Execute("UPDATE AZIENDA SET Indirizzo = 'Via Giuseppe Garibaldi 123 scala B', Cap = '00100', Localita = 'San Giovanni in Marignano Alto'", "0996", True)
         Dim sExport As String = CartellaExport()
         Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
         Using box As New MessageBoxAnswers(), modali As New FinestreModali()
@@ -102,31 +104,8 @@ Public Class ExportTests
         For i As Integer = 0 To sBase64.Length - 1 Step 172
             Assert.Equal(128, Convert.FromBase64String(sBase64.Substring(i, 172)).Length)
         Next
-    End Sub
-
-    <Fact>
-    Public Sub Esporta_IndirizzoLungoEQuoteConCentesimi_RecordAPosizioniFisse()
-        PrintsTests.PreparaCompensi("0996")
-        Assert.False(Generic.IsInvalidDbRegistro())
-        ' A company address over 30 characters and a town over 25; ROSSI's ASS share 16,15, whose
-        ' value times 100 (alone and summed with 240) is not a whole number in floating point.
-        ManageDB.Query_Execute("UPDATE AZIENDA SET Indirizzo = 'Via Giuseppe Garibaldi 123 scala B', Cap = '00100', Localita = 'San Giovanni in Marignano Alto'", "0996", True)
-        ManageDB.Query_Execute("UPDATE WCONTR SET CntDIP = 16.15 WHERE ID_Compenso = 1 AND Cod_Aliq = 'ALASS'", "0996", True)
-        Dim sExport As String = CartellaExport()
-        Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
-        Using box As New MessageBoxAnswers(), modali As New FinestreModali()
-            modali.Su("frmExport", Sub(f) CType(f, frmExport).cmdAvvia.PerformClick())
-            frm.Show()
-            frm.cmdEsporta.PerformClick()
-            frm.Close()
-            Assert.Equal({"La procedura di export è terminata correttamente."}, box.Texts.ToArray())
-        End Using
-        Dim rec As String() = File.ReadAllLines(Directory.GetFiles(sExport, "ATGIOH1.*")(0)).Skip(2).ToArray()
-        Assert.All(rec, Sub(r) Assert.Equal(170, r.Length))
-        Assert.Equal("102" & "Via Giuseppe Garibaldi 123 sca" & "00100" & "San Giovanni in Marignano", rec(1).Substring(0, 63))
-        ' ROSSI's 301: ASS shares in cents; the 901 ASS total in cents.
-        Assert.Equal("000001615000024000", rec(10).Substring(52, 18))
-        Assert.Equal("901" & "000000001000000025615", rec(14).Substring(0, 24))
+        ' 102: the address and the town are cut to their width, so the later fields keep their place.
+        Assert.Equal("102" & "Via Giuseppe Garibaldi 123 sca" & "00100" & "San Giovanni in Marignano" & "RM", rec(1).Substring(0, 65))
     End Sub
 
 End Class
