@@ -86,6 +86,8 @@ Public Class ExportTests
         ' Company 0996 also keeps the plain records, in the transmission file ATGIOH1.* of the board members.
         PrintsTests.PreparaCompensi("0996")
         Assert.False(Generic.IsInvalidDbRegistro())
+        ' A company address over its 30 characters and a town over its 25.
+        ManageDB.Query_Execute("UPDATE AZIENDA SET Indirizzo = 'Via Giuseppe Garibaldi 123 scala B', Cap = '00100', Localita = 'San Giovanni in Marignano Alto'", "0996", True)
         Dim sExport As String = CartellaExport()
         Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
         Using box As New MessageBoxAnswers(), modali As New FinestreModali()
@@ -136,6 +138,8 @@ Public Class ExportTests
         For i As Integer = 0 To sBase64.Length - 1 Step 172
             Assert.Equal(128, Convert.FromBase64String(sBase64.Substring(i, 172)).Length)
         Next
+        ' 102: the address and the town are cut to their width, so the later fields keep their place.
+        Assert.Equal("102" & "Via Giuseppe Garibaldi 123 sca" & "00100" & "San Giovanni in Marignano" & "RM", rec(1).Substring(0, 65))
     End Sub
 
     <Fact>
