@@ -619,8 +619,8 @@ Public Class frmAnagraficaDipendente
 
     Private Sub cmdAnnulla_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAnnulla.Click
         ' Cancelling a new record clears the form and shows the first journalist of the period by
-        ' surname and name, without the active-only filter. If the period is empty, the form stays
-        ' blank.
+        ' surname and name, among those that ShowForm loads (active-only filter, flCoCoCo before
+        ' 2015). If there is none, the form stays blank.
         If pIDDipendente = 0 Then
             Pulisci()
             Try
@@ -630,6 +630,8 @@ Public Class frmAnagraficaDipendente
                 sSQL = " SELECT * From STORICO_DIP, DIPENDENTI "
                 sSQL = sSQL & " WHERE ID_Periodo = " & rifIDPeriodo
                 sSQL = sSQL & " AND STORICO_DIP.id_Dipendente=DIPENDENTI.id_Dipendente "
+                If fSoloAttivi Then sSQL = sSQL & " AND STORICO_DIP.Attivo = -1 "
+                If rifUltimoAnno < 2015 Then sSQL = sSQL & " AND STORICO_DIP.flCoCoCo = -1 "
                 sSQL = sSQL & " ORDER BY Cognome, Nome"
                 Call Query_Select(sSQL, rifCodAzienda, tDiplav)
                 If tDiplav.Rows.Count > 0 Then

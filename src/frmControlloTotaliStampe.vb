@@ -59,9 +59,9 @@ Public Class frmControlloTotaliStampe
                         ss(1) = IIf(.IsNull("MatricolaAz") = True, "", .Item("MatricolaAz"))
                         ss(2) = IIf(.IsNull("Riga") = True, 0, .Item("Riga"))
                         ss(3) = GetErrorePreStampe(.Item("Tipo"))
-                        ' A null Nominativo or Nota fails the string conversion and stops loading
-                        ' the remaining rows.
-                        ss(4) = .Item("Nota")
+                        ' A null Nominativo fails the string conversion and stops loading the
+                        ' remaining rows. A null Nota becomes "".
+                        ss(4) = .Item("Nota") & ""
 
                         objItem = New ListViewItem(ss)
                     Else
@@ -69,7 +69,7 @@ Public Class frmControlloTotaliStampe
                         ss(0) = .Item("Nominativo")
                         ss(1) = IIf(.IsNull("Riga") = True, 0, .Item("Riga"))
                         ss(2) = GetErrorePreStampe(.Item("Tipo"))
-                        ss(3) = .Item("Nota")
+                        ss(3) = .Item("Nota") & ""
 
                         objItem = New ListViewItem(ss)
                     End If

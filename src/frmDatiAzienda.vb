@@ -28,8 +28,9 @@ Public Class frmDatiAzienda
         Me.Show()
 
         ' Runs before the Try below. When the version check fails it closes and disposes this
-        ' form.
+        ' form, and loading stops.
         Call LoadContribuzione(sCodAzienda)
+        If Me.IsDisposed Then Exit Sub
 
         Try
 
@@ -350,7 +351,9 @@ Public Class frmDatiAzienda
 
             Controlli = True
 
-        Catch
+        Catch ex As Exception
+            Generic.RegistraErrore(Main.rifCodAzienda, Me.Name, "Controlli", Err.Number, Err.Description)
+            MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Dasm.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Controlli = False
         End Try
     End Function
@@ -562,11 +565,11 @@ Public Class frmDatiAzienda
     End Sub
 
     ''' <summary>
-    ''' Months above 12 are rejected when the field loses focus.
+    ''' Months above 12, and month 0, are rejected when the field loses focus.
     ''' </summary>
     Private Sub txtMese_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMese.LostFocus
         If txtMese.Text <> "" Then
-            If CInt(txtMese.Text) > 12 Then
+            If CInt(txtMese.Text) > 12 Or CInt(txtMese.Text) < 1 Then
                 MessageBox.Show("Mese errato", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtMese.Focus()
             End If

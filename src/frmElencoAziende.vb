@@ -313,7 +313,7 @@ Public Class frmElencoAziende
 
     Private Sub cmdAggiungi_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAggiungi.Click
         objOpenFile.Filter = "Access file (*.mdb)|*.mdb"
-        objOpenFile.ShowDialog()
+        If objOpenFile.ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
         If objOpenFile.FileName = "" Then Exit Sub
 
         Dim rs As DataTable
@@ -352,9 +352,14 @@ Public Class frmElencoAziende
             End If
 
             ' Copying a file onto itself raises an IOException, so the copy is skipped when the
-            ' chosen file is already in the database folder.
+            ' chosen file is already in the database folder. A file that the copy replaces is first
+            ' saved in BCK_DB, so that a code mismatch below can put it back.
+            Dim bCopiato, bSostituito As Boolean
             If Path.GetFullPath(objOpenFile.FileName) <> Path.GetFullPath(GetLocazioneDB() + fname) Then
+                bSostituito = File.Exists(GetLocazioneDB() + fname)
+                If bSostituito Then BackupMDB(GetLocazioneDB() + fname)
                 File.Copy(objOpenFile.FileName, GetLocazioneDB() + fname, True)
+                bCopiato = True
             End If
 
             'Se il file è un db dell'Azienda effettua dei controlli
@@ -366,12 +371,16 @@ Public Class frmElencoAziende
             rs = New DataTable
             Call Query_Select(strSql, Codice, rs)
 
-            ' On a code mismatch the file in the database folder is deleted, even when it was
-            ' picked from there and not copied.
+            ' On a code mismatch the copy is undone: a replaced file comes back from BCK_DB, a new
+            ' one is deleted, and a file picked from the database folder stays.
             If rs.Rows.Count = 0 Then
                 MessageBox.Show("Codice Azienda non corrispondente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
-                System.IO.File.Delete(GetLocazioneDB() + fname)
+                If bSostituito Then
+                    File.Copy(GetApplicationPath() & "BCK_DB\" & fname, GetLocazioneDB() + fname, True)
+                ElseIf bCopiato Then
+                    System.IO.File.Delete(GetLocazioneDB() + fname)
+                End If
                 Exit Sub
             End If
 

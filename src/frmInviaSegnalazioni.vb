@@ -314,6 +314,9 @@ Public Class frmInviaSegnalazioni
                 RegistraErrore(rifCodAzienda, Me.Name, "InviaMail", Err.Number, Err.Description)
                 retError = True
             End Try
+            ' Sent or not, the attachments' file streams are closed and the message is released.
+            msg.Attachments.Dispose()
+            msg.Dispose()
 
             If retError = True Then
                 InviaMail = -1

@@ -240,6 +240,11 @@ Public Class CompanyTests
         Assert.False(scheda.cmdSuccessivo.Enabled)
         scheda.cmdPrecedente.PerformClick()
         Assert.Equal("BIANCHI", scheda.txtCognome.Text)
+        ' Annulla on a new card shows the first active collaborator, not the inactive ALBANI.
+        Giornalista("ALBANI", "ANNA", False)
+        scheda.cmdNuovo.PerformClick()
+        scheda.cmdAnnulla.PerformClick()
+        Assert.Equal("BIANCHI", scheda.txtCognome.Text)
 
         scheda.cmdRetribuzioni.PerformClick()
         Assert.Equal("BIANCHI LUIGI", Forms.frmCompensi.lblNomeGiornalista.Text)

@@ -45,6 +45,26 @@ Public Class ExportTests
         Assert.Contains("Con Contratto a Tempo determinato senza Data fine", sStampa)
         Assert.Contains("ROSSI MARIO", sStampa)
         Assert.False(Directory.Exists(sExport) AndAlso Directory.GetFiles(sExport).Length > 0)
+
+        ' Anomalies without a Nota, for company 0152 (with Matricola) and the others: all listed.
+        Dim dt As System.Data.DataTable = Main.ControlliPreStampe(Main.rifIDPeriodo)
+        For Each r As System.Data.DataRow In dt.Rows
+            r("Nota") = DBNull.Value
+        Next
+        For Each sCod As String In {"0152", "0001"}
+            Main.rifCodAzienda = sCod
+            Dim iRighe As Integer = -1
+            Using box As New MessageBoxAnswers(), modali As New FinestreModali()
+                modali.Su("frmControlloTotaliStampe", Sub(f)
+                                                          iRighe = CType(f, frmControlloTotaliStampe).lstDipendenti.Items.Count
+                                                          CType(f, frmControlloTotaliStampe).cmdUscita.PerformClick()
+                                                      End Sub)
+                NORLEBEX.My.MyProject.Forms.frmControlloTotaliStampe.ShowForm(dt)
+                Assert.Empty(box.Texts)
+            End Using
+            Assert.Equal(2, iRighe)
+        Next
+        Main.rifCodAzienda = "0001"
     End Sub
 
     <Fact>

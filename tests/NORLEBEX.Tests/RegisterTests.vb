@@ -50,7 +50,8 @@ Public Class RegisterTests
                     For Each c As Control In f.Controls
                         If TypeOf c Is TextBox Then c.Text = sTesto
                     Next
-                    f.DialogResult = dr
+                    ' OK as the user gives it, with the window's default button (a file dialog's Open).
+                    If dr = DialogResult.OK AndAlso f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.DialogResult = dr
                     tmr.Stop()
                 End If
             Next
@@ -153,7 +154,7 @@ Public Class RegisterTests
         ManageDB.Query_Execute("DELETE * FROM AZIENDE", "", True)
         Avvio()
         Dim frm As frmElencoAziende = Forms.frmElencoAziende
-        Using box As New MessageBoxAnswers(), dlg As New RispostaFinestra("", DialogResult.Cancel)
+        Using box As New MessageBoxAnswers(), dlg As New RispostaFinestra("", DialogResult.OK)
             frm.objOpenFile.FileName = sFuori
             frm.cmdAggiungi.PerformClick()
             Assert.Contains("Operazione effettuata correttamente", box.AllText())
@@ -163,16 +164,28 @@ Public Class RegisterTests
         Assert.Equal("04/2024", frm.lstElencoAziende.Items(0).SubItems(2).Text)
 
         ' The archive already in the DB folder replaces itself: nothing is copied.
-        Using box As New MessageBoxAnswers(DialogResult.Yes), dlg As New RispostaFinestra("", DialogResult.Cancel)
+        Using box As New MessageBoxAnswers(DialogResult.Yes), dlg As New RispostaFinestra("", DialogResult.OK)
             frm.objOpenFile.FileName = Path.Combine(TestEnv.AppDir, "DB", "dbDASM0152A.mdb")
             frm.cmdAggiungi.PerformClick()
             Assert.Equal({"Azienda già presente nel registro. Procedere con la sostituzione?"}, box.Texts)
         End Using
 
+        ' Replaced by an archive of another company: the registered archive stays as it was.
+        Dim sEstraneo As String = Path.Combine(TestEnv.AppDir, "DB", "Altro", "dbDASM0152A.mdb")
+        Directory.CreateDirectory(Path.GetDirectoryName(sEstraneo))
+        File.Copy(Path.Combine(TestEnv.AppDir, "Template", "dbNORLEBEXBase.mdb"), sEstraneo)
+        Using box As New MessageBoxAnswers(DialogResult.Yes), dlg As New RispostaFinestra("", DialogResult.OK)
+            frm.objOpenFile.FileName = sEstraneo
+            frm.cmdAggiungi.PerformClick()
+            Assert.Contains("Codice Azienda non corrispondente", box.AllText())
+        End Using
+        Assert.True(File.Exists(Path.Combine(TestEnv.AppDir, "DB", "dbDASM0152A.mdb")))
+        Assert.Equal("0152", Leggi("SELECT Cod_Azienda FROM AZIENDA", "0152").Rows(0)(0))
+
         ' The same archive under another company's name.
         Dim sAltro As String = Path.Combine(TestEnv.AppDir, "dbDASM0004C.mdb")
         File.Copy(sFuori, sAltro, True)
-        Using box As New MessageBoxAnswers(), dlg As New RispostaFinestra("", DialogResult.Cancel)
+        Using box As New MessageBoxAnswers(), dlg As New RispostaFinestra("", DialogResult.OK)
             frm.objOpenFile.FileName = sAltro
             frm.cmdAggiungi.PerformClick()
             Assert.Contains("Codice Azienda non corrispondente", box.AllText())
