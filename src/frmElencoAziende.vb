@@ -352,14 +352,14 @@ Public Class frmElencoAziende
             End If
 
             ' Copying a file onto itself raises an IOException, so the copy is skipped when the
-            ' chosen file is already in the database folder. A file that the copy replaces is first
-            ' saved in BCK_DB, so that a code mismatch below can put it back.
-            Dim bCopiato, bSostituito As Boolean
+            ' chosen file is already in the database folder. The content of a file that the copy
+            ' replaces is kept, so that a code mismatch below can put it back.
+            Dim Copiato As Boolean
+            Dim Originale() As Byte = Nothing
             If Path.GetFullPath(objOpenFile.FileName) <> Path.GetFullPath(GetLocazioneDB() + fname) Then
-                bSostituito = File.Exists(GetLocazioneDB() + fname)
-                If bSostituito Then BackupMDB(GetLocazioneDB() + fname)
+                If File.Exists(GetLocazioneDB() + fname) Then Originale = File.ReadAllBytes(GetLocazioneDB() + fname)
                 File.Copy(objOpenFile.FileName, GetLocazioneDB() + fname, True)
-                bCopiato = True
+                Copiato = True
             End If
 
             'Se il file è un db dell'Azienda effettua dei controlli
@@ -371,14 +371,14 @@ Public Class frmElencoAziende
             rs = New DataTable
             Call Query_Select(strSql, Codice, rs)
 
-            ' On a code mismatch the copy is undone: a replaced file comes back from BCK_DB, a new
+            ' On a code mismatch the copy is undone: a replaced file gets its content back, a new
             ' one is deleted, and a file picked from the database folder stays.
             If rs.Rows.Count = 0 Then
                 MessageBox.Show("Codice Azienda non corrispondente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
-                If bSostituito Then
-                    File.Copy(GetApplicationPath() & "BCK_DB\" & fname, GetLocazioneDB() + fname, True)
-                ElseIf bCopiato Then
+                If Originale IsNot Nothing Then
+                    File.WriteAllBytes(GetLocazioneDB() + fname, Originale)
+                ElseIf Copiato Then
                     System.IO.File.Delete(GetLocazioneDB() + fname)
                 End If
                 Exit Sub
