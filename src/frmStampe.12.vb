@@ -688,7 +688,7 @@ Partial Public Class frmStampe
             '--*****************************   Blocco Richiedente   *****************************
             '--**********************************************************************************
 
-            stringBuild.Append("<d style= 'page-break-after: always'>&nbsp;</d>")
+            stringBuild.Append("<div style= 'page-break-after: always'>&nbsp;</div>")
             ' The page-break element just above starts the applicant's declaration on a new
             ' printed page when the preview is printed.
             stringBuild.Append("<tr><td><br /></td></tr>")

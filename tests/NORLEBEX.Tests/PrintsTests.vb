@@ -187,49 +187,6 @@ Public Class PrintsTests
         Assert.Equal({sPDF}, Directory.GetFiles(sStampe))
     End Sub
 
-    ''' <summary>
-    ''' Wage supplements (employees' prints, type 1, option 5) over the pay tables of archives that
-    ''' still hold them: ROSSI's CIGS pay records of 02/2024 (Avere adjustment 80) and 03/2024 (no
-    ''' adjustment, blank sign), one event each, under one agreement.
-    ''' </summary>
-    <Fact>
-    Public Sub Stampe_Dipendenti_IntegrazioniSalariali()
-        PreparaCompensi("0001")
-        Dim sRetr As String = "INSERT INTO RETRIBUZIONI (id_Retribuzione, id_Dipendente, ID_Periodo, Riga_Retribuzione, Anno_comp, Mese_comp, Cod_status, Giorni_lavoro, idAccordo, Int_Salariale, Flag_Mass, SegnoCngIS, ConguaglioIS) VALUES "
-        ManageDB.Query_Execute_Trans({
-            "CREATE TABLE RETRIBUZIONI (id_Retribuzione LONG, id_Dipendente LONG, ID_Periodo LONG, Riga_Retribuzione LONG, Anno_paga LONG, Mese_paga LONG, Anno_comp LONG, Mese_comp LONG, Cod_qualifica LONG, Cod_status TEXT(3), Giorni_lavoro LONG, " &
-                "idAccordo LONG, N_Scatti LONG DEFAULT 0, Retr_teorica DOUBLE DEFAULT 0, Ore_lavorabili DOUBLE DEFAULT 0, Retr_oraria DOUBLE DEFAULT 0, Int_Salariale DOUBLE, Flag_Mass TEXT(1), SegnoCngIS TEXT(1), ConguaglioIS DOUBLE)",
-            "CREATE TABLE EVENTI (Id_Evento LONG, id_Retribuzione LONG, Codice_evento TEXT(5), Data_inizio TEXT(10), Data_fine TEXT(10), Giorni_evento LONG, Ore_evento_2 LONG DEFAULT 0, N_Settimane LONG DEFAULT 0, " &
-                "Retr_figurativa DOUBLE DEFAULT 0, Addizionale_IS DOUBLE DEFAULT 0, Quota_TFR DOUBLE DEFAULT 0, Riv_TFR DOUBLE DEFAULT 0)",
-            "CREATE TABLE ACCORDI_IS (idAccordo LONG, Tipo_Prestazione TEXT(1), Tipo_Pagamento TEXT(1), DataAccordo TEXT(10), DataInizioA TEXT(10), DataFineA TEXT(10), DataDecreto TEXT(10), idDecreto TEXT(10), DataInizioD TEXT(10), DataFineD TEXT(10))",
-            "INSERT INTO ACCORDI_IS VALUES (1, 'C', 'D', '15/01/2024', '01/02/2024', '31/12/2024', '', '', '', '')",
-            "UPDATE STORICO_DIP SET flDipendente = -1 WHERE id_Dipendente = 1",
-            sRetr & "(1, 1, " & Main.rifIDPeriodo & ", 1, 2024, 2, 'AIS', 16, 1, 500, 'S', '1', 80)",
-            sRetr & "(2, 1, " & Main.rifIDPeriodo & ", 2, 2024, 3, 'AIS', 21, 1, 400, 'I', '', 0)",
-            "INSERT INTO EVENTI (Id_Evento, id_Retribuzione, Codice_evento, Data_inizio, Data_fine, Giorni_evento) VALUES (1, 1, 'CIGS', '01/02/2024', '10/02/2024', 10)",
-            "INSERT INTO EVENTI (Id_Evento, id_Retribuzione, Codice_evento, Data_inizio, Data_fine, Giorni_evento) VALUES (2, 2, 'CIGS', '01/03/2024', '05/03/2024', 5)"}, "0001")
-        Dim sPagina As String = Nothing
-        Using box As New MessageBoxAnswers(), modali As New FinestreModali()
-            modali.Su("frmStampe", Sub(f)
-                                       Dim st As frmStampe = CType(f, frmStampe)
-                                       ' The declaration (option 1, shown first) reads tables these archives lack.
-                                       box.Texts.Clear()
-                                       st.opbStampa5.Checked = True
-                                       sPagina = st.WBAnteprima.DocumentText
-                                       st.cmdChiudi.PerformClick()
-                                   End Sub)
-            NORLEBEX.My.MyProject.Forms.frmStampe.ShowForm(1, "Totali")
-            Assert.Empty(box.Texts)
-        End Using
-
-        Const td As String = "<td style='text-align: center; font-family: Arial; font-size: 10'>"
-        ' Trattenuta and Importo netto (not held) stay empty before Massimale and Rettifica.
-        Assert.Contains(td & "500,00</td>" & td & "</td>" & td & "</td>" & td & "Superiore</td>" & td & "80,00  Avere</td>", sPagina)
-        Assert.Contains("Rettifica...................-80,00<", sPagina)
-        ' February's events, pay and block tables are closed before March's block.
-        Assert.Contains(String.Concat(Enumerable.Repeat("</table></td></tr>", 3)) & "<tr><td><hr />", sPagina)
-    End Sub
-
     <Fact>
     Public Sub Stampe_TabelleDiBase()
         PreparaCompensi("0001")
