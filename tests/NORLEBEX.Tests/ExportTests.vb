@@ -13,6 +13,40 @@ Public Class ExportTests
     End Function
 
     <Fact>
+    Public Sub Esporta_NomeProposto0152EntroI26Caratteri()
+        TestEnv.Reset()
+        TestEnv.NewCompany("0152", 2024, 9)
+        CartellaExport()
+        Using box As New MessageBoxAnswers(), modali As New FinestreModali()
+            modali.Su("frmExport", Sub(f)
+                                       CType(f, frmExport).cmdAvvia.PerformClick()
+                                       f.Close()
+                                   End Sub)
+            NORLEBEX.My.MyProject.Forms.frmExport.ShowDialog()
+            Assert.Empty(box.Texts)
+        End Using
+        ' "normale" of a run in September is cut to the 26 characters the name allows.
+        Assert.EndsWith("\Dasm0152" & MonthName(9) & "2024norma", Main.rifFileExport)
+    End Sub
+
+    <Fact>
+    Public Sub Esporta_RipetutaConLoStessoNome_ChiedeESovrascrive()
+        PrintsTests.PreparaCompensi("0001")
+        Dim sExport As String = CartellaExport()
+        Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
+        Using box As New MessageBoxAnswers(DialogResult.OK, DialogResult.Yes), modali As New FinestreModali()
+            modali.Su("frmExport", Sub(f) CType(f, frmExport).cmdAvvia.PerformClick())
+            frm.Show()
+            frm.cmdEsporta.PerformClick()
+            frm.cmdEsporta.PerformClick()
+            frm.Close()
+            Assert.Equal({"La procedura di export è terminata correttamente.", "Il file risulta già presente. Si desidera sovrascriverlo?",
+                          "La procedura di export è terminata correttamente."}, box.Texts.ToArray())
+        End Using
+        Assert.Equal({"Dasm0001" & MonthName(3) & "2024.dmi"}, Directory.GetFiles(sExport).Select(Function(f) Path.GetFileName(f)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Esporta_FermataDalleAnomalie_ElencoEStampa()
         PrintsTests.PreparaCompensi("0001")
         ' ROSSI's pay record without months worked (check 1), VERDI's fixed-term contract without end (check 9).
@@ -45,6 +79,26 @@ Public Class ExportTests
         Assert.Contains("Con Contratto a Tempo determinato senza Data fine", sStampa)
         Assert.Contains("ROSSI MARIO", sStampa)
         Assert.False(Directory.Exists(sExport) AndAlso Directory.GetFiles(sExport).Length > 0)
+
+        ' Anomalies without a Nota, for company 0152 (with Matricola) and the others: all listed.
+        Dim dt As System.Data.DataTable = Main.ControlliPreStampe(Main.rifIDPeriodo)
+        For Each r As System.Data.DataRow In dt.Rows
+            r("Nota") = DBNull.Value
+        Next
+        For Each sCod As String In {"0152", "0001"}
+            Main.rifCodAzienda = sCod
+            Dim iRighe As Integer = -1
+            Using box As New MessageBoxAnswers(), modali As New FinestreModali()
+                modali.Su("frmControlloTotaliStampe", Sub(f)
+                                                          iRighe = CType(f, frmControlloTotaliStampe).lstDipendenti.Items.Count
+                                                          CType(f, frmControlloTotaliStampe).cmdUscita.PerformClick()
+                                                      End Sub)
+                NORLEBEX.My.MyProject.Forms.frmControlloTotaliStampe.ShowForm(dt)
+                Assert.Empty(box.Texts)
+            End Using
+            Assert.Equal(2, iRighe)
+        Next
+        Main.rifCodAzienda = "0001"
     End Sub
 
     <Fact>
@@ -52,6 +106,8 @@ Public Class ExportTests
         ' Company 0996 also keeps the plain records, in the transmission file ATGIOH1.* of the board members.
         PrintsTests.PreparaCompensi("0996")
         Assert.False(Generic.IsInvalidDbRegistro())
+        ' A company address over its 30 characters and a town over its 25.
+        ManageDB.Query_Execute("UPDATE AZIENDA SET Indirizzo = 'Via Giuseppe Garibaldi 123 scala B', Cap = '00100', Localita = 'San Giovanni in Marignano Alto'", "0996", True)
         Dim sExport As String = CartellaExport()
         Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
         Using box As New MessageBoxAnswers(), modali As New FinestreModali()
@@ -102,6 +158,23 @@ Public Class ExportTests
         For i As Integer = 0 To sBase64.Length - 1 Step 172
             Assert.Equal(128, Convert.FromBase64String(sBase64.Substring(i, 172)).Length)
         Next
+        ' 102: the address and the town are cut to their width, so the later fields keep their place.
+        Assert.Equal("102" & "Via Giuseppe Garibaldi 123 sca" & "00100" & "San Giovanni in Marignano" & "RM", rec(1).Substring(0, 65))
+    End Sub
+
+    <Fact>
+    Public Sub Gzip_IlFileDaCriptareTornaUgualeByteperByte()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "norlebex-gzip-" & Guid.NewGuid().ToString("N"))
+        Dim dati As Byte() = Text.Encoding.ASCII.GetBytes("101 RIGA" & vbCrLf & "901")
+        File.WriteAllBytes(sFile, dati)
+        Call New Zip().Comprimi(sFile, sFile & ".tar")
+        ' Any gzip reader finds the very bytes of the file.
+        Using gz As New Compression.GZipStream(File.OpenRead(sFile & ".tar"), Compression.CompressionMode.Decompress), ms As New MemoryStream()
+            gz.CopyTo(ms)
+            Assert.Equal(dati, ms.ToArray())
+        End Using
+        File.Delete(sFile)
+        File.Delete(sFile & ".tar")
     End Sub
 
 End Class

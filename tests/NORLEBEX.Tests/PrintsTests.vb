@@ -129,6 +129,8 @@ Public Class PrintsTests
     <Fact>
     Public Sub Stampe_DaTotaliStampe_DenunciaDettaglioF24_AnteprimaEPDF()
         PreparaCompensi("0001")
+        ' VERDI's record is a correction: its taxable amount is negative.
+        ManageDB.Query_Execute("UPDATE WCOMP SET Imponibile = -800 WHERE id_Compenso = 3", "0001")
         Dim frm As frmTotaliStampe = NORLEBEX.My.MyProject.Forms.frmTotaliStampe
         Dim pagine As New List(Of String)
         Dim iFogli As Integer
@@ -177,6 +179,7 @@ Public Class PrintsTests
         Assert.Contains("BIANCHI ANNA", pagine(1))
         Assert.Contains("Collaboratore coordinato e continuativo direttore", pagine(1))
         Assert.Contains("Collaboratore etero-organizzato", pagine(1))
+        Assert.Contains(">800,00</td><td style='text-align: center; font-family: Arial; font-size: 10'>-800,00</td>", pagine(1))
         Assert.Contains(">CGS2</td><td style='text-align: center; font-family: Arial; font-size: 12'>00001</td><td style='text-align: center; font-family: Arial; font-size: 12'>12 / 2023</td><td style='text-align: right; font-family: Arial; font-size: 12'>256,00<", pagine(2))
         Assert.True(iFogli >= 1)
         Dim sPDF As String = Path.Combine(sStampe, "Denuncia.pdf")
