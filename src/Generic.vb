@@ -785,8 +785,9 @@ Public Class Generic
         End Try
     End Sub
     Public Shared Sub AddFile(ByVal s As ZipOutputStream, ByVal file As String, ByVal crc As Crc32, ByVal basepath As String)
+        Dim fstream As FileStream = Nothing
         Try
-            Dim fstream As FileStream = System.IO.File.OpenRead(file)
+            fstream = System.IO.File.OpenRead(file)
             ' The whole file is read into a single buffer, so its length must fit in an Integer.
             Dim buffer(CInt(fstream.Length) - 1) As Byte 'Fast Buffer
             fstream.Read(buffer, 0, buffer.Length)
@@ -805,6 +806,7 @@ Public Class Generic
 
 
         Catch ex As Exception
+            If fstream IsNot Nothing Then fstream.Close()
             Throw (ex)
         End Try
     End Sub
