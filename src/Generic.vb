@@ -6,7 +6,7 @@ Imports System.Collections
 Imports System.Reflection
 Imports Microsoft.Win32
 Imports ICSharpCode.SharpZipLib.Zip
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports System.Xml
 Public Class Generic
     Public Shared Function GetLocazioneDB() As String
