@@ -300,7 +300,7 @@ Public Class AggiornamentiArchvio
                 ' Both versions lose their dots before the comparison, so "6.0.1" becomes 601. The
                 ' check is meaningful only when the application and the template store the version
                 ' in the same dotted form.
-                Dim numeroVersione As Integer = CInt(GetAppVersion().ToString().Replace(".", ""))
+                Dim numeroVersione As Integer = CInt(GetAppVersion().Replace(".", ""))
                 ' The template's Azienda table must have at least one row, or this line throws.
                 Dim numeroVersioneDB As Integer = CInt(daControllo.Rows(0)("Versione").ToString().Replace(".", ""))
 

@@ -305,7 +305,7 @@ Public Class Generic
 
     Public Shared Function GetApplicationPath() As String
         Try
-            GetApplicationPath = Assembly.GetExecutingAssembly.Location.ToString
+            GetApplicationPath = Assembly.GetExecutingAssembly.Location
             ' The result always ends with a backslash, and callers append file names directly.
             GetApplicationPath = GetApplicationPath.Substring(0, GetApplicationPath.LastIndexOf(IO.Path.DirectorySeparatorChar)) & "\"
         Catch ex As Exception
@@ -392,7 +392,7 @@ Public Class Generic
                 Query_Select(sSQL, sPosGarleria, dt)
                 ' Versions are compared as integers after removing the dots. For example,
                 ' "01.02.03" becomes 10203.
-                VersioneEXE = GetAppVersion().ToString.Replace(".", "")
+                VersioneEXE = GetAppVersion().Replace(".", "")
                 VersioneDB = dt.Rows(0)("Versione").ToString.Replace(".", "")
 
                 ' An executable older than the archive stops processing. A newer one upgrades the
