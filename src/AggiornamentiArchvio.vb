@@ -293,16 +293,16 @@ Public Class AggiornamentiArchvio
             If pControlla = True Then
 
                 ' Controllo per evitare di aggiornare gli archivi con il programma errato
-                Dim daControllo As New DataTable
+                Dim dtControllo As New DataTable
                 sSQL = "Select Versione from Azienda"
-                Query_Select_Template(sSQL, daControllo)
+                Query_Select_Template(sSQL, dtControllo)
 
                 ' Both versions lose their dots before the comparison, so "6.0.1" becomes 601. The
                 ' check is meaningful only when the application and the template store the version
                 ' in the same dotted form.
                 Dim numeroVersione As Integer = CInt(GetAppVersion().Replace(".", ""))
                 ' The template's Azienda table must have at least one row, or this line throws.
-                Dim numeroVersioneDB As Integer = CInt(daControllo.Rows(0)("Versione").ToString().Replace(".", ""))
+                Dim numeroVersioneDB As Integer = CInt(dtControllo.Rows(0)("Versione").ToString().Replace(".", ""))
 
                 If numeroVersione <> numeroVersioneDB Then
                     MessageBox.Show("Versioni incongruenti tra applicazione ed archivio di base." & vbLf & _

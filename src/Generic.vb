@@ -572,10 +572,10 @@ Public Class Generic
     End Function
 
     Public Shared Function ControllaCF(ByVal CF As String) As Boolean
-        Dim z As New CodiceFiscale
+        Dim objCF As New CodiceFiscale
         Try
             ' Only the exact result "OK" counts as valid, and any exception gives False.
-            If (z.TestCheckCF(CF)) = "OK" Then
+            If (objCF.TestCheckCF(CF)) = "OK" Then
                 Return True
             Else
                 Return False
