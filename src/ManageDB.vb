@@ -269,7 +269,7 @@ Public Class ManageDB
     ''' <param name="sSql">Array di stringhe contenente le query da eseguire</param>
     ''' <remarks></remarks>
     Public Shared Function Query_Execute_Trans(ByVal sSql() As String, ByVal sPosGarleria As String, Optional ByVal valori()() As Object = Nothing) As Boolean
-        Dim Tmp As Int32
+        Dim iQuery As Int32
         Dim MyTrans As OleDb.OleDbTransaction
         '--------------------------------------------------
         Dim MyComm As OleDbCommand
@@ -304,16 +304,16 @@ Public Class ManageDB
 
             MyTrans = MyConn.BeginTransaction()
 
-            For Tmp = 0 To sSQL.Length - 1
+            For iQuery = 0 To sSQL.Length - 1
                 ' Empty entries are skipped. In VB a Nothing string also equals "", so Nothing
                 ' entries are skipped too. An empty array commits an empty transaction and returns
                 ' True.
-                If sSQL(Tmp) <> "" Then
+                If sSQL(iQuery) <> "" Then
                     MyComm = New OleDbCommand()
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
-                    MyComm.CommandText = sSQL(Tmp)
-                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
+                    MyComm.CommandText = sSQL(iQuery)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(iQuery))
                     MyComm.Connection = MyConn
                     ' OleDb rejects a command on a connection with a pending transaction unless
                     ' that command's Transaction is set.
@@ -331,9 +331,9 @@ Public Class ManageDB
             ' undoes every statement already run in the batch.
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
             If MyConn.State <> ConnectionState.Closed Then MyConn.Close()
-            ' Tmp still holds the index of the failing statement, so the log shows that
+            ' iQuery still holds the index of the failing statement, so the log shows that
             ' statement's text; past the array's end (a failed commit) it shows none.
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans", Err.Number, Err.Description & " - " & If(iQuery < sSQL.Length, sSQL(iQuery), ""))
             ''mi pare sia giusto creare ambulatorialmente
             ''l'indice. Forse  bisogna farlo in automatico ma per ora va bene così
             ''2010/05/10
@@ -342,11 +342,11 @@ Public Class ManageDB
 
             If GetAppVersion() = "05.05.07" Then
                 Try
-                    If Tmp = 119 Then
+                    If iQuery = 119 Then
                         Query_Execute("CREATE UNIQUE INDEX Cod_credito ON CREDITI (Cod_credito, idCredito) With PRIMARY", rifCodAzienda)
                         MessageBox.Show("Generato indice Crediti", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
-                    If Tmp = 121 Then
+                    If iQuery = 121 Then
                         Query_Execute("CREATE UNIQUE INDEX PrimaryKey ON CREDITI_M (Cod_credito, Mese_Comp, Anno_Comp, id_Periodo) With PRIMARY", rifCodAzienda)
                         MessageBox.Show("Generato indice Crediti_m", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
@@ -369,7 +369,7 @@ Public Class ManageDB
     ''' <param name="sSql">Array di stringhe contenente le query da eseguire</param>
     ''' <remarks></remarks>
     Public Shared Function Query_Execute_Trans_MDBPeriodo(ByVal sSql() As String, ByVal sDBPath As String, Optional ByVal valori()() As Object = Nothing) As Boolean
-        Dim Tmp As Int32
+        Dim iQuery As Int32
         Dim MyTrans As OleDb.OleDbTransaction
         '--------------------------------------------------
         Dim MyComm As OleDbCommand
@@ -387,13 +387,13 @@ Public Class ManageDB
             '--------------------------------------------
             MyTrans = MyConn.BeginTransaction()
 
-            For Tmp = 0 To sSQL.Length - 1
-                If sSQL(Tmp) <> "" Then
+            For iQuery = 0 To sSQL.Length - 1
+                If sSQL(iQuery) <> "" Then
                     MyComm = New OleDbCommand()
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
-                    MyComm.CommandText = sSQL(Tmp)
-                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
+                    MyComm.CommandText = sSQL(iQuery)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(iQuery))
                     MyComm.Connection = MyConn
                     MyComm.Transaction = MyTrans
                     MyComm.ExecuteNonQuery()
@@ -407,7 +407,7 @@ Public Class ManageDB
         Catch ex As Exception
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
             If MyConn.State <> ConnectionState.Closed Then MyConn.Close()
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans_MDBPeriodo", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Query_Execute_Trans_MDBPeriodo", Err.Number, Err.Description & " - " & If(iQuery < sSQL.Length, sSQL(iQuery), ""))
             Throw ex
 
         Finally
@@ -522,7 +522,7 @@ Public Class ManageDB
     ''' <remarks></remarks>
     Public Shared Function Connection_Execute_Trans(ByVal sSql() As String, ByVal objConnection As System.Data.OleDb.OleDbConnection, Optional ByVal valori()() As Object = Nothing) As Boolean
         Dim MyTrans As OleDb.OleDbTransaction
-        Dim Tmp As Int32
+        Dim iQuery As Int32
         '--------------------------------------------------
         Dim MyComm As OleDbCommand
         '--------------------------------------------------
@@ -531,13 +531,13 @@ Public Class ManageDB
             ' failure.
             MyTrans = objConnection.BeginTransaction()
 
-            For Tmp = 0 To sSQL.Length - 1
-                If sSQL(Tmp) <> "" Then
+            For iQuery = 0 To sSQL.Length - 1
+                If sSQL(iQuery) <> "" Then
                     MyComm = New OleDbCommand()
                     MyComm.CommandTimeout = 0
                     MyComm.CommandType = CommandType.Text
-                    MyComm.CommandText = sSQL(Tmp)
-                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(Tmp))
+                    MyComm.CommandText = sSQL(iQuery)
+                    If valori IsNot Nothing Then AggiungiParametri(MyComm, valori(iQuery))
                     MyComm.Connection = objConnection
                     MyComm.Transaction = MyTrans
                     MyComm.ExecuteNonQuery()
@@ -549,7 +549,7 @@ Public Class ManageDB
             Return True
         Catch ex As Exception
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
-            Call RegistraErrore(rifCodAzienda, "ManageDB", "Connection_Execute_Trans", Err.Number, Err.Description & " - " & If(Tmp < sSQL.Length, sSQL(Tmp), ""))
+            Call RegistraErrore(rifCodAzienda, "ManageDB", "Connection_Execute_Trans", Err.Number, Err.Description & " - " & If(iQuery < sSQL.Length, sSQL(iQuery), ""))
             Throw ex
         End Try
     End Function
