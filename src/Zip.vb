@@ -13,8 +13,7 @@ Public Class Zip
         Dim StreamCompresso As GZipStream = Nothing
 
         If (Not File.Exists(origine)) Then
-            Dim ec As New Exception("File da comprimere inestisistente")
-            Throw ec
+            Throw New Exception("File da comprimere inestisistente")
         Else
             ReadBytes = Nothing
         End If
@@ -49,8 +48,7 @@ Public Class Zip
 
         'Se il file non esiste mandamo una Exception. 
         If (Not File.Exists(Origine)) Then
-            Dim ec As New Exception(("File da decomprimere inestisistente"))
-            Throw ec
+            Throw New Exception(("File da decomprimere inestisistente"))
         Else
             DatiLetti = Nothing
         End If
