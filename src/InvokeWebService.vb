@@ -41,7 +41,7 @@ Friend Class InvokeWebService
             importer.CodeGenerationOptions = CodeGenerationOptions.GenerateProperties
 
 
-            ' Step C: Compile the proxy class. ---------------------------------
+            ' Compile the proxy class. ---------------------------------
 
             ' Create a CodeDOM namespace
             Dim codeNS As New CodeNamespace()
