@@ -74,7 +74,7 @@ Partial Public Class frmTotaliStampe
                         If Not IsNumeric(Strings.Left(rifCodAzienda, 1)) Then
                             strSQL = strSQL & DecodificaCodiceAzienda(rifCodAzienda) & "', "
                         Else
-                            strSQL = strSQL & rifCodAzienda.ToString.PadLeft(5, "0") & "', "
+                            strSQL = strSQL & rifCodAzienda.PadLeft(5, "0") & "', "
                         End If
 
                         strSQL = strSQL & Virgola(myImporto) & ", "
@@ -87,7 +87,7 @@ Partial Public Class frmTotaliStampe
                         If Not IsNumeric(Strings.Left(rifCodAzienda, 1)) Then
                             strSQL = strSQL & DecodificaCodiceAzienda(rifCodAzienda) & "', "
                         Else
-                            strSQL = strSQL & rifCodAzienda.ToString.PadLeft(5, "0") & "', "
+                            strSQL = strSQL & rifCodAzienda.PadLeft(5, "0") & "', "
                         End If
 
                         strSQL = strSQL & Virgola(myImporto) & ", "
@@ -122,7 +122,7 @@ Partial Public Class frmTotaliStampe
                         If Not IsNumeric(Strings.Left(rifCodAzienda, 1)) Then
                             strSQL = strSQL & DecodificaCodiceAzienda(rifCodAzienda) & "', "
                         Else
-                            strSQL = strSQL & rifCodAzienda.ToString.PadLeft(5, "0") & "', "
+                            strSQL = strSQL & rifCodAzienda.PadLeft(5, "0") & "', "
                         End If
 
                         strSQL = strSQL & Virgola(myImporto) & ", "
@@ -136,7 +136,7 @@ Partial Public Class frmTotaliStampe
                         If Not IsNumeric(Strings.Left(rifCodAzienda, 1)) Then
                             strSQL = strSQL & DecodificaCodiceAzienda(rifCodAzienda) & "', "
                         Else
-                            strSQL = strSQL & rifCodAzienda.ToString.PadLeft(5, "0") & "', "
+                            strSQL = strSQL & rifCodAzienda.PadLeft(5, "0") & "', "
                         End If
 
                         strSQL = strSQL & Virgola(myImporto) & ", "
