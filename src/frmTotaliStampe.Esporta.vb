@@ -351,7 +351,7 @@ Partial Public Class frmTotaliStampe
             i = 0
 
             Dim sMsg As String : sMsg = "" : Dim sLine As String : sLine = ""
-            Dim iAnno As Integer
+            Dim iGiornoAnno As Integer
             Dim sCodFiscDatore As String
             Dim sCodTipoRecord As String
             sCodFiscDatore = "02430700589"
@@ -362,8 +362,8 @@ Partial Public Class frmTotaliStampe
             ' HHmmss. Day 45 at 14:30:05 gives "ATGIOH1.DYYYY045.T143005".
             sCodTipoRecord = sCodTipoRecord & Strings.Left(Format(Now(), "yyyyMMddHHmmss"), 4)
             Dim dData As Date : dData = Today
-            iAnno = dData.DayOfYear
-            sCodTipoRecord = sCodTipoRecord & zPad(iAnno, 3)
+            iGiornoAnno = dData.DayOfYear
+            sCodTipoRecord = sCodTipoRecord & zPad(iGiornoAnno, 3)
             sCodTipoRecord = sCodTipoRecord & ".T"
             sCodTipoRecord = sCodTipoRecord & Strings.Right(Format(Now(), "yyyyMMddHHmmss"), 6)
             ' This reuses the form's sr field. The INPGI.DMI writer was already closed before this
