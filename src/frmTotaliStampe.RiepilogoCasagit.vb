@@ -215,7 +215,7 @@ Partial Public Class frmTotaliStampe
         Dim rsSomma As DataTable
         Dim DRec As DataRow
         Dim sSQL As String
-        Dim TotCasagit As Double
+        Dim TotCompensi As Double
         Try
             rsSomma = New DataTable
 
@@ -237,7 +237,7 @@ Partial Public Class frmTotaliStampe
             lstCompensi.Columns.Add("Imponibile", 95, HorizontalAlignment.Right)
             lstCompensi.Columns.Add("Somme a debito", 95, HorizontalAlignment.Right)
 
-            TotCasagit = 0
+            TotCompensi = 0
 
             For Each DRec In rsSomma.Rows
                 Dim itmX(3) As String
@@ -245,7 +245,7 @@ Partial Public Class frmTotaliStampe
                 itmX(1) = DRec("N_coll")
                 itmX(2) = Format(DRec("Imponibile"), "N")
                 itmX(3) = Format(DRec("Debito"), "N")
-                TotCasagit = TotCasagit + DRec("Debito")
+                TotCompensi = TotCompensi + DRec("Debito")
 
                 Dim lstListItem As New ListViewItem(itmX)
 
@@ -253,7 +253,7 @@ Partial Public Class frmTotaliStampe
 
                 lstCompensi.Items.Add(lstListItem)
             Next
-            txtTotaleCompensi.Text = Format(TotCasagit, "N")
+            txtTotaleCompensi.Text = Format(TotCompensi, "N")
 
         Catch Ex As Exception
             Call RegistraErrore(rifCodAzienda, Me.Name, "VisualizzaCompensi", Err.Number, Err.Description)
