@@ -482,7 +482,7 @@ Public Class RSAEncryption
                     Else
                         ' The last partial line is written without a line end. When the length
                         ' divides exactly, the file ends with a line end instead.
-                        Print(hFileCrypt, " " & s.Substring(i).PadRight(iLineLenght, CType("#", Char)))
+                        Print(hFileCrypt, " " & s.Substring(i).PadRight(iLineLenght, "#"c))
                         Exit For
                     End If
                 Next
