@@ -102,7 +102,7 @@ Public Class RSAEncryption
     ''' Same block scheme as EncryptString, but on raw bytes, with a built-in key chosen by
     ''' sFileType.
     ''' </summary>
-    Private Function EncryptBinary(ByVal objReader As Byte(), ByVal sFileType As String, ByVal iBitsChiavi As Integer, Optional ByVal bBase64 As Boolean = True, Optional ByRef arByteResult As Byte() = Nothing) As String
+    Private Function EncryptBinary(ByVal arBytePlain As Byte(), ByVal sFileType As String, ByVal iBitsChiavi As Integer, Optional ByVal bBase64 As Boolean = True, Optional ByRef arByteResult As Byte() = Nothing) As String
         Try
             Dim xPublicKey As String
             Dim rsa As System.Security.Cryptography.RSACryptoServiceProvider
@@ -134,7 +134,7 @@ Public Class RSAEncryption
 
             ' iBitsChiavi must match the size of the chosen key.
             iByteChiave = iBitsChiavi / 8
-            bPlainText = objReader
+            bPlainText = arBytePlain
             iLunghezzaBlocco = iByteChiave - 11
             lLunghezzaTestoInChiaro = bPlainText.Length
             iNumeroCicli = Math.Truncate(lLunghezzaTestoInChiaro / iLunghezzaBlocco)
