@@ -91,13 +91,13 @@ Partial Public Class frmTotaliStampe
                 End If
             End If
 
-            Dim tb As New DataTable
+            Dim DtTStoricoAz As New DataTable
             sSQL = "SELECT flImportGP from STORICO_AZ where id_Periodo = " & rifIDPeriodo
-            Query_Select(sSQL, rifCodAzienda, tb)
+            Query_Select(sSQL, rifCodAzienda, DtTStoricoAz)
 
             ' One STORICO_AZ row is expected for the period. A flImportGP of 0 declares the file
             ' as "m"; any other value declares it as "i".
-            If tb.Rows(0).Item("flImportGP") = 0 Then
+            If DtTStoricoAz.Rows(0).Item("flImportGP") = 0 Then
                 sFLCasagit = "m"
             Else
                 sFLCasagit = "i"
