@@ -8,7 +8,7 @@ Partial Public Class frmTotaliStampe
     Private Function EsportaGS() As Integer
         Dim sMsg As String
         Dim CodiceFiscale, CodFiscaleAnte As String
-        Dim rsAz, rsRecord, rsDip, rsMesi As DataTable
+        Dim rsMesiComp, rsRecord, rsAzienda, rsMesi As DataTable
         Dim iTipoInvio As String
         Dim NumDipendente As Integer
         Dim sNumDipendente, Vuoto5, Vuoto6 As String
@@ -41,7 +41,7 @@ Partial Public Class frmTotaliStampe
             NumProgressivo = 0
             iTipoInvio = "  "
 
-            rsAz = New DataTable
+            rsMesiComp = New DataTable
 
             sSQL = "SELECT WCOMP.Anno_comp, WCOMP.Mese_comp"
             sSQL = sSQL & " From WCOMP"
@@ -49,23 +49,23 @@ Partial Public Class frmTotaliStampe
             sSQL = sSQL & " Where (WCOMP.Compenso + WCOMP.m_Infortuni) > 0 and WCOMP.ID_Periodo = " & rifIDPeriodo
             sSQL = sSQL & " GROUP BY WCOMP.Anno_comp, WCOMP.Mese_comp"
             sSQL = sSQL & " ORDER BY WCOMP.Anno_comp DESC , WCOMP.Mese_comp DESC "
-            Query_Select(sSQL, rifCodAzienda, rsAz)
+            Query_Select(sSQL, rifCodAzienda, rsMesiComp)
 
-            If rsAz.Rows.Count = 0 Then
+            If rsMesiComp.Rows.Count = 0 Then
                 MessageBox.Show("Gestione separata: Non risultano compensi valorizzati ", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Function
             Else
                 ' Months are read newest first, so row 0 is the latest month with compensation.
                 ' "02" means several months with the latest equal to the reference month. "01"
                 ' means only that month. "03" means the latest month is not the reference month.
-                If rsAz.Rows.Count > 1 Then
-                    If rsAz.Rows(0)("Mese_comp") = rifUltimoMese And rsAz.Rows(0)("Anno_comp") = rifUltimoAnno Then
+                If rsMesiComp.Rows.Count > 1 Then
+                    If rsMesiComp.Rows(0)("Mese_comp") = rifUltimoMese And rsMesiComp.Rows(0)("Anno_comp") = rifUltimoAnno Then
                         iTipoInvio = "02"
                     Else
                         iTipoInvio = "03"
                     End If
-                ElseIf rsAz.Rows.Count = 1 Then
-                    If rsAz.Rows(0)("Mese_comp") = rifUltimoMese And rsAz.Rows(0)("Anno_comp") = rifUltimoAnno Then
+                ElseIf rsMesiComp.Rows.Count = 1 Then
+                    If rsMesiComp.Rows(0)("Mese_comp") = rifUltimoMese And rsMesiComp.Rows(0)("Anno_comp") = rifUltimoAnno Then
                         iTipoInvio = "01"
                     Else
                         iTipoInvio = "03"
@@ -75,7 +75,7 @@ Partial Public Class frmTotaliStampe
                 ' Each month produces a full block: the 101 and 102 company records, the worker
                 ' records, then one 901 totals record. Counters reset here. NumDipendente grows by
                 ' one per month and goes to every Scrivi call of that block.
-                For I = 0 To rsAz.Rows.Count - 1
+                For I = 0 To rsMesiComp.Rows.Count - 1
                     Application.DoEvents()
                     Attesa("Esportazione Gestione Separata")
                     NumDipendente = NumDipendente + 1
@@ -86,32 +86,32 @@ Partial Public Class frmTotaliStampe
                     totImponibili = 0
                     NumProgressivo = 0
 
-                    rsDip = New DataTable
+                    rsAzienda = New DataTable
 
                     sSQL = "SELECT flImportGS from STORICO_AZ where id_Periodo = " & rifIDPeriodo
-                    Query_Select(sSQL, rifCodAzienda, rsDip)
+                    Query_Select(sSQL, rifCodAzienda, rsAzienda)
 
                     ' Rows(0) requires a STORICO_AZ row for the period; without one it throws and
                     ' the Catch returns 0. A zero flImportGS writes "m", any other value "i".
-                    If rsDip.Rows(0)("flImportGS") = 0 Then
+                    If rsAzienda.Rows(0)("flImportGS") = 0 Then
                         tipoIntegrazione = "m"
                     Else
                         tipoIntegrazione = "i"
                     End If
-                    rsDip.Clear()
+                    rsAzienda.Clear()
 
                     sSQL = "SELECT * FROM AZIENDA"
-                    Query_Select(sSQL, rifCodAzienda, rsDip)
+                    Query_Select(sSQL, rifCodAzienda, rsAzienda)
 
                     'RECORD DA 100 A 199 - DATI  FORMALI 
-                    sMsg = "101" & Strings.Left(Trim(rsDip.Rows(0)("Cod_fiscale")) + Space(16), 16) & rifCodAzienda & Space(2) & Strings.Left(Trim(rsDip.Rows(0)("Ragione_sociale1")) + " " + Trim(rsDip.Rows(0)("Ragione_sociale2")) + Space(60), 60) & Space(4)
+                    sMsg = "101" & Strings.Left(Trim(rsAzienda.Rows(0)("Cod_fiscale")) + Space(16), 16) & rifCodAzienda & Space(2) & Strings.Left(Trim(rsAzienda.Rows(0)("Ragione_sociale1")) + " " + Trim(rsAzienda.Rows(0)("Ragione_sociale2")) + Space(60), 60) & Space(4)
                     ' Contribution and contract codes always come from the reference month, not
                     ' from this block's month. Right("00" & x, 2) gives two digits, so 5 becomes
                     ' "05".
                     sMsg = sMsg & AppVersion & "IPGI1" & Space(2) & "E" & Strings.Right("00" & getCodContribuzione(rifUltimoMese, rifUltimoAnno, Nothing), 2) & Strings.Right("00" & getCodContratto(rifUltimoMese, rifUltimoAnno, Nothing), 2) & tipoIntegrazione & "00"
-                    sMsg = sMsg & rsAz.Rows(I)("Anno_comp") & Strings.Right("00" & rsAz.Rows(I)("Mese_comp"), 2)
+                    sMsg = sMsg & rsMesiComp.Rows(I)("Anno_comp") & Strings.Right("00" & rsMesiComp.Rows(I)("Mese_comp"), 2)
                     sMsg = sMsg & Space(2) & "GS"
-                    sMsg = sMsg & Strings.Left(Trim(rsDip.Rows(0)("P_IVA")) & Space(11), 11)
+                    sMsg = sMsg & Strings.Left(Trim(rsAzienda.Rows(0)("P_IVA")) & Space(11), 11)
                     sMsg = sMsg & Space(8)
 
                     ' When getAscii126 returns True, the export stops before this record is
@@ -127,11 +127,11 @@ Partial Public Class frmTotaliStampe
                     End If
 
                     'RECORD DA 100 A 199 - DATI FORMALI AZIENDA
-                    sMsg = "102" & Strings.Left(rsDip.Rows(0)("Indirizzo").ToString().PadRight(30, " "c), 30) & rsDip.Rows(0)("Cap").ToString().PadLeft(5, "0"c) & Strings.Left(rsDip.Rows(0)("Localita").ToString().PadRight(25, " "c), 25)
+                    sMsg = "102" & Strings.Left(rsAzienda.Rows(0)("Indirizzo").ToString().PadRight(30, " "c), 30) & rsAzienda.Rows(0)("Cap").ToString().PadLeft(5, "0"c) & Strings.Left(rsAzienda.Rows(0)("Localita").ToString().PadRight(25, " "c), 25)
                     ' Text fields are padded and then cut to their width, so a longer value does
                     ' not move the later fields. Cap is zero-filled on the left to five
                     ' characters.
-                    sMsg = sMsg & rsDip.Rows(0)("Provincia").ToString().PadRight(2, " "c) & Strings.Left(rsDip.Rows(0)("referente_azienda").ToString().PadRight(30, " "c), 30) & rsDip.Rows(0)("Prefisso").ToString().PadLeft(4, " "c) & Strings.Left(rsDip.Rows(0)("Telefono").ToString().PadRight(9, " "c), 9)
+                    sMsg = sMsg & rsAzienda.Rows(0)("Provincia").ToString().PadRight(2, " "c) & Strings.Left(rsAzienda.Rows(0)("referente_azienda").ToString().PadRight(30, " "c), 30) & rsAzienda.Rows(0)("Prefisso").ToString().PadLeft(4, " "c) & Strings.Left(rsAzienda.Rows(0)("Telefono").ToString().PadRight(9, " "c), 9)
                     sMsg = sMsg & Space(33)
 
                     If getAscii126(sMsg, "") Then
@@ -143,7 +143,7 @@ Partial Public Class frmTotaliStampe
                     End If
 
                     ' Called with the block month as MM/YYYY before WRDip is read for this month.
-                    PreparaTotaliGS(Strings.Right("00" & rsAz.Rows(I)("Mese_comp"), 2) & "/" & rsAz.Rows(I)("Anno_comp"))
+                    PreparaTotaliGS(Strings.Right("00" & rsMesiComp.Rows(I)("Mese_comp"), 2) & "/" & rsMesiComp.Rows(I)("Anno_comp"))
 
                     rsRecord = New DataTable
 
@@ -341,7 +341,7 @@ Partial Public Class frmTotaliStampe
                     sMsg = "901"
                     ' Same MM/YYYY text passed to PreparaTotaliGS. It must match WRDip.Periodo
                     ' exactly, since Periodo is compared as a string.
-                    sPeriodoCompPrec = Strings.Right("00" & rsAz.Rows(I)("Mese_comp"), 2) & "/" & rsAz.Rows(I)("Anno_comp")
+                    sPeriodoCompPrec = Strings.Right("00" & rsMesiComp.Rows(I)("Mese_comp"), 2) & "/" & rsMesiComp.Rows(I)("Anno_comp")
 
                     sSQL = "SELECT DISTINCTROW WRDip.Cod_fiscale "
                     sSQL = sSQL & "From WRDip "
