@@ -16,7 +16,7 @@ Partial Public Class frmStampe
     Private Sub TabellaEventi()
         Try
             Dim k As Integer
-            Dim dtCodErr As DataTable
+            Dim dtEventi As DataTable
             Dim sSQL As String
             Dim strBuilder As New StringBuilder
             Dim TextToPrint As String
@@ -56,15 +56,15 @@ Partial Public Class frmStampe
             strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'><b>Fine validità</b></td>")
             strBuilder.Append("</tr>")
 
-            dtCodErr = New DataTable
+            dtEventi = New DataTable
             sSQL = "SELECT * from TAB_EVENTI "
             sSQL &= " order by Des_evento "
-            Call ManageDB.Query_Select(sSQL, rifCodAzienda, dtCodErr)
+            Call ManageDB.Query_Select(sSQL, rifCodAzienda, dtEventi)
 
             ' With no events, only the header row is printed.
-            For k = 0 To dtCodErr.Rows.Count - 1
+            For k = 0 To dtEventi.Rows.Count - 1
                 strBuilder.Append("<tr>")
-                With dtCodErr.Rows(k)
+                With dtEventi.Rows(k)
                     strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'>" & RTrim(.Item("Cod_evento")) & "</td>")
                     strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>" & .Item("Des_evento") & "</td>")
                     ' Only a flag equal to 1 marks the field. Any other value still emits a cell
@@ -220,7 +220,7 @@ Partial Public Class frmStampe
     Private Sub TabellaStatus()
         Try
             Dim k As Integer
-            Dim dtCodErr As DataTable
+            Dim dtStatus As DataTable
             Dim sSQL As String
             Dim strBuilder As New StringBuilder
             strBuilder.Append("<html><title>DASM - Denuncia Aziendale Dipendenti</title><table style='width: 100%; text-align: center' cellpadding='2'>")
@@ -240,17 +240,17 @@ Partial Public Class frmStampe
             strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'><b>Note</b></td>")
             strBuilder.Append("</tr>")
 
-            dtCodErr = New DataTable
+            dtStatus = New DataTable
             sSQL = "SELECT Codice, Descrizione FROM Tab_Status "
             ' Codes in this list never appear in the preview, even though they exist in
             ' Tab_Status.
             sSQL &= " where Codice not in ('190', '208', 'CIS', '178') "
             sSQL &= " Order by Descrizione"
-            Call ManageDB.Query_Select(sSQL, rifCodAzienda, dtCodErr)
+            Call ManageDB.Query_Select(sSQL, rifCodAzienda, dtStatus)
 
-            For k = 0 To dtCodErr.Rows.Count - 1
+            For k = 0 To dtStatus.Rows.Count - 1
                 strBuilder.Append("<tr>")
-                With dtCodErr.Rows(k)
+                With dtStatus.Rows(k)
                     strBuilder.Append("<td style='text-align: center; font-family: Arial; font-size: 12'>" & RTrim(.Item("Codice")) & "</td>")
                     strBuilder.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>" & .Item("Descrizione") & "</td>")
                     ' Trailing blanks are removed before matching, so a padded code still hits its
@@ -362,7 +362,7 @@ Partial Public Class frmStampe
     Private Sub TabellaQualifiche()
         Try
             Dim k As Integer
-            Dim i As Integer
+            Dim iCodContratto As Integer
             Dim dtQualificheINPGI As DataTable
             Dim sSQL As String
             Dim strBuilder As New StringBuilder
@@ -375,12 +375,12 @@ Partial Public Class frmStampe
 
             strBuilder.Append("<tr>")
             TipoContratto = ""
-            i = 0
+            iCodContratto = 0
             ' The same contract code both picks the heading text and filters TAB_QUALIFICA below.
-            i = getCodContratto(rifUltimoMese, rifUltimoAnno, Nothing)
+            iCodContratto = getCodContratto(rifUltimoMese, rifUltimoAnno, Nothing)
             ' Only codes 1 to 5 have a label. Any other value leaves TipoContratto empty, so the
             ' heading ends after "Qualifiche".
-            Select Case i
+            Select Case iCodContratto
                 Case 1
                     TipoContratto = "valide per il contratto C.C.N.L. FIEG - FNSI"
                 Case 2
@@ -411,7 +411,7 @@ Partial Public Class frmStampe
             ' Sgravio is null.
             sSQL &= " FROM TAB_QUALIFICA LEFT JOIN TAB_SGRAVI ON TAB_QUALIFICA.Cod_sgravio = TAB_SGRAVI.Codice "
             ' The contract code is an Integer, so it is concatenated without quotes.
-            sSQL &= " WHERE TAB_QUALIFICA.Cod_Contratto = " & i
+            sSQL &= " WHERE TAB_QUALIFICA.Cod_Contratto = " & iCodContratto
             ' Ordering by the base code first keeps each base qualification next to the variants
             ' derived from it.
             sSQL &= " ORDER BY TAB_QUALIFICA.Cod_Qualifica_Base, TAB_QUALIFICA.Cod_Qualifica"
