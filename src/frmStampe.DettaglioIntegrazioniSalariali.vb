@@ -11,7 +11,7 @@ Partial Public Class frmStampe
     ''' </summary>
     Private Sub DettaglioIntegrazioniSalariali(ByVal sPeriodoStampa As String)
         Try
-            Dim rivid As Integer, j As Integer
+            Dim CurrIDAccordo As Integer, j As Integer
             Dim CurrIDDip As Long
             Dim CurrIDRig As Long
             Dim Data_Rettifica As String
@@ -112,7 +112,7 @@ Partial Public Class frmStampe
             ' group, print the agreement header, and skip closing a previous block.
             CurrIDDip = 0                   'inizializza dipendente
             CurrIDRig = 0                   'inizializza retribuzione
-            rivid = 0                       'inizializza accordo
+            CurrIDAccordo = 0               'inizializza accordo
             CurrentData = ""                'inizializza data
 
             'Inizializzazione Totali scritture
@@ -141,7 +141,7 @@ Partial Public Class frmStampe
                     ' competence changes. CurrIDDip and CurrentData are updated only on rows that
                     ' have an event. After an adjustment-only row, the next row is compared with
                     ' the last row that had an event.
-                    If CurrIDDip <> .Item("Dipendenti.ID_Dipendente") Or rivid <> .Item("idAccordo") Or CurrentData <> (.Item("Mese_comp") & .Item("Anno_comp")) Then        'Controllo su cambio integrazione salariale
+                    If CurrIDDip <> .Item("Dipendenti.ID_Dipendente") Or CurrIDAccordo <> .Item("idAccordo") Or CurrentData <> (.Item("Mese_comp") & .Item("Anno_comp")) Then        'Controllo su cambio integrazione salariale
                         NuovaRigaEventi = False
                         Costruisci_Rig = False
                         NuovaRigaSalari = True
@@ -159,7 +159,7 @@ Partial Public Class frmStampe
                         End If
 
                         '------ STAMPA INTESTAZIONE ACCORDO -------
-                        If rivid <> .Item("idAccordo") Then                   'Se cambia l'accordo della prestazione.
+                        If CurrIDAccordo <> .Item("idAccordo") Then                   'Se cambia l'accordo della prestazione.
 
                             ' The agreement header is printed only when idAccordo differs from the
                             ' last one seen. Because rows are sorted by agreement, this happens
@@ -218,7 +218,7 @@ Partial Public Class frmStampe
 
                             ' This is stored after the header so that later rows of the same
                             ' agreement skip it.
-                            rivid = .Item("idAccordo")
+                            CurrIDAccordo = .Item("idAccordo")
 
                         End If
 
@@ -481,7 +481,7 @@ Partial Public Class frmStampe
                                 strHTML.Append("</td>")
                                 strHTML.Append("</tr>")
                             Else
-                                If CurrIDDip <> RecSet.Rows(j + 1).Item("Dipendenti.ID_Dipendente") Or rivid <> RecSet.Rows(j + 1).Item("idAccordo") Or CurrentData <> (RecSet.Rows(j + 1).Item("Mese_comp") & RecSet.Rows(j + 1).Item("Anno_comp")) Then    ' Interrompe la tabella se inizia un nuovo blocco
+                                If CurrIDDip <> RecSet.Rows(j + 1).Item("Dipendenti.ID_Dipendente") Or CurrIDAccordo <> RecSet.Rows(j + 1).Item("idAccordo") Or CurrentData <> (RecSet.Rows(j + 1).Item("Mese_comp") & RecSet.Rows(j + 1).Item("Anno_comp")) Then    ' Interrompe la tabella se inizia un nuovo blocco
                                     strHTML.Append("</table>")
                                     strHTML.Append("</td>")
                                     strHTML.Append("</tr>")
