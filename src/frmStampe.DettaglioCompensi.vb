@@ -23,7 +23,7 @@ Partial Public Class frmStampe
             Dim sTable As StringBuilder
             Dim bPrimaVolta, bPrimaVoltaRec, bPrimaVoltaGesCli As Boolean
             Dim sNomeDip As String
-            Dim numRecGes, RigaGes As Integer
+            Dim numRecCop, RigaGes As Integer
             Dim TabellaGes As DataTable
             Dim TabellaMesiCop As DataTable
             Dim sMesiCop As String
@@ -192,8 +192,8 @@ Partial Public Class frmStampe
                         Query_Select(strSQL, rifCodAzienda, TabellaMesiCop)
 
                         sMesiCop = ""
-                        For numRecGes = 0 To TabellaMesiCop.Rows.Count - 1
-                            sMesiCop = sMesiCop & TabellaMesiCop.Rows(numRecGes)("Mese_Cop") & "/" & TabellaMesiCop.Rows(numRecGes)("Anno_Cop") & " "
+                        For numRecCop = 0 To TabellaMesiCop.Rows.Count - 1
+                            sMesiCop = sMesiCop & TabellaMesiCop.Rows(numRecCop)("Mese_Cop") & "/" & TabellaMesiCop.Rows(numRecCop)("Anno_Cop") & " "
                         Next
                         sTable.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & RTrim(sMesiCop) & "</td>")
 
