@@ -19,7 +19,7 @@ Partial Public Class frmStampe
             Dim lIdRet As Long
             Dim DtRis As DataTable
             Dim sSql As String
-            Dim sMsg As String
+            Dim sNomeDip As String
             Dim bMesePaga As Boolean
             Dim bMeseComp As Boolean
             Dim sSegno As String
@@ -129,14 +129,14 @@ Partial Public Class frmStampe
                     End If
 
                     lIdDip = Row("Dipendenti.ID_Dipendente")
-                    sMsg = RTrim(Row("Cognome")) + " " + RTrim(Row("Nome"))
+                    sNomeDip = RTrim(Row("Cognome")) + " " + RTrim(Row("Nome"))
 
                     'RIFERIMENTO DIPENDENTE.
                     sTestoHtml.Append("<tr>")
                     sTestoHtml.Append("<td style='text-align: left; font-family: Arial; font-size: 12'>")
                     sTestoHtml.Append("<table border='0' style='width: 100%;'>")
                     sTestoHtml.Append("<tr>")
-                    sTestoHtml.Append("<td style='text-align: left; width:40%; font-family: Arial; font-size: 12'><b>" & sMsg & "</b></td>")
+                    sTestoHtml.Append("<td style='text-align: left; width:40%; font-family: Arial; font-size: 12'><b>" & sNomeDip & "</b></td>")
                     sTestoHtml.Append("<td style='text-align: left; width:40%; font-family: Arial; font-size: 11'>" & Row("Cod_Fiscale") & "</td>")
                     ' flMassimaleAnnuo is an Access boolean, so -1 means set.
                     sTestoHtml.Append("<td style='text-align: left; width:20%; font-family: Arial; font-size: 11'>" & IIf(Row("flMassimaleAnnuo") = -1, "Sistema contributivo", "") & "</td>")
