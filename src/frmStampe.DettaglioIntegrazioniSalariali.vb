@@ -395,12 +395,9 @@ Partial Public Class frmStampe
                         End If
 
                         'Memorizza l'attuale data negli eventi
-                        Dim strTestoApp As String
                         ' Month and year are joined with no separator to form the key compared at
                         ' the start of each row.
-                        strTestoApp = .Item("Mese_comp") & .Item("Anno_comp")
-
-                        CurrentData = strTestoApp
+                        CurrentData = .Item("Mese_comp") & .Item("Anno_comp")
 
                         strHTML.Append("<tr>")
 
