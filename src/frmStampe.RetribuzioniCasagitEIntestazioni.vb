@@ -8,10 +8,10 @@ Partial Public Class frmStampe
         Try
 
             Dim i As Integer
-            ' This holds the id of the last employee written, not a recordset.
-            Dim RsRetribuzioni As Long
+            ' This holds the id of the last employee written.
+            Dim lIdDip As Long
             ' This holds the id of the last pay record written.
-            Dim RsEvento As Long
+            Dim lIdRet As Long
             Dim RstRet As DataTable
             Dim sStringaSql As String
             Dim bIntestazione As Boolean
@@ -93,8 +93,8 @@ Partial Public Class frmStampe
 
             Call ManageDB.Query_Select(sStringaSql, rifCodAzienda, RstRet)
 
-            RsRetribuzioni = 0
-            RsEvento = 0
+            lIdDip = 0
+            lIdRet = 0
             For i = 0 To RstRet.Rows.Count - 1
 
                 'primo ciclo dei dipendenti
@@ -103,13 +103,13 @@ Partial Public Class frmStampe
                 ' This is a control break on the employee. It relies on the ORDER BY keeping each
                 ' employee's rows together, and on 0 never being a real employee id, because 0 is
                 ' the starting value.
-                If RsRetribuzioni <> RstRet.Rows(i).Item("Dipendenti.ID_Dipendente") Then
+                If lIdDip <> RstRet.Rows(i).Item("Dipendenti.ID_Dipendente") Then
                     bBreakRetr = False
                     bBreakEven = False
                     bIntestazione = True
                     ' The previous employee's table is closed only when one was opened, so the
                     ' first employee skips this.
-                    If RsRetribuzioni <> 0 Then
+                    If lIdDip <> 0 Then
                         'chiusura tabella retribuzioni
                         sb.Append("</table>")
                         'chiusura row
@@ -121,7 +121,7 @@ Partial Public Class frmStampe
                         sb.Append("</td>")
                         sb.Append("</tr>")
                     End If
-                    RsRetribuzioni = RstRet.Rows(i).Item("Dipendenti.ID_Dipendente")
+                    lIdDip = RstRet.Rows(i).Item("Dipendenti.ID_Dipendente")
 
                     'cognome + " " + Nome
                     sNomeCompleto = RTrim(RstRet.Rows(i).Item("Cognome")) & " " & RTrim(RstRet.Rows(i).Item("Nome"))
@@ -149,12 +149,12 @@ Partial Public Class frmStampe
 
                     ' The event join repeats a pay record once per event. The pay header and
                     ' values are written only on the first of those rows, when the pay id changes.
-                    If RsEvento <> RstRet.Rows(i).Item("ID_Retribuzione") Then
+                    If lIdRet <> RstRet.Rows(i).Item("ID_Retribuzione") Then
 
                         bPiediPag = True
 
                         bBreakEven = False
-                        RsEvento = RstRet.Rows(i).Item("ID_Retribuzione")
+                        lIdRet = RstRet.Rows(i).Item("ID_Retribuzione")
 
                         ' Only the first pay record of an employee opens the pay table. Later pay
                         ' records of the same employee add their rows to that same table.
@@ -281,7 +281,7 @@ Partial Public Class frmStampe
                                 'chiusura row
                                 sb.Append("</td>")
                                 sb.Append("</tr>")
-                            ElseIf RstRet.Rows(i + 1).Item("ID_Retribuzione") <> RsEvento Then
+                            ElseIf RstRet.Rows(i + 1).Item("ID_Retribuzione") <> lIdRet Then
                                 'chiusura tabella Evento
                                 sb.Append("</table>")
                                 'chiusura row
@@ -307,7 +307,7 @@ Partial Public Class frmStampe
                             'chiusura row
                             sb.Append("</td>")
                             sb.Append("</tr>")
-                        ElseIf RstRet.Rows(i + 1).Item("Dipendenti.ID_Dipendente") <> RsRetribuzioni Then
+                        ElseIf RstRet.Rows(i + 1).Item("Dipendenti.ID_Dipendente") <> lIdDip Then
                             'chiusura tabella Retribuzioni
                             sb.Append("</table>")
                             'chiusura row
