@@ -50,7 +50,7 @@ Partial Public Class frmStampe
             Dim dr As DataRow = dt_RESId.Rows(0)
 
             ' Holds the registration date taken from Prot_Richiesta near the end.
-            Dim sNOME As String
+            Dim sDataRegistrazione As String
 
             ' HTML non-breaking space, appended after the applicant label and name on the second
             ' page.
@@ -1149,17 +1149,17 @@ Partial Public Class frmStampe
             stringBuild.Append("</td>")
             ' The registration date is cut out of the protocol string, not read from a date
             ' column.
-            sNOME = ""
+            sDataRegistrazione = ""
             ' Assumes Prot_Richiesta has at least 22 characters, with a yyyyMMdd date at offset
             ' 14. A shorter protocol throws here and the form is not shown.
-            sNOME = dr("Prot_Richiesta").ToString.Substring(14, 8)
+            sDataRegistrazione = dr("Prot_Richiesta").ToString.Substring(14, 8)
             ' Reorders yyyyMMdd into dd/MM/yyyy. For example, if the eight characters are
             ' "12345678", the result is "78/56/1234". The characters are not checked as digits or
             ' as a valid date.
-            sNOME = sNOME.Substring(6, 2) & "/" & sNOME.Substring(4, 2) & "/" & sNOME.Substring(0, 4)
+            sDataRegistrazione = sDataRegistrazione.Substring(6, 2) & "/" & sDataRegistrazione.Substring(4, 2) & "/" & sDataRegistrazione.Substring(0, 4)
             ' MeseDenuncia and AnnoDenuncia are printed as stored, with no zero padding, so a
             ' month of 3 prints as "3/" and not "03/".
-            RigaTesto = "Richiesta registrata in data " & sNOME & " nella denuncia del periodo " & dr("MeseDenuncia") & "/" & dr("AnnoDenuncia")
+            RigaTesto = "Richiesta registrata in data " & sDataRegistrazione & " nella denuncia del periodo " & dr("MeseDenuncia") & "/" & dr("AnnoDenuncia")
             stringBuild.Append("<td colspan='2' style='text-align: left; font-family: Arial; font-size: 18;  width: 97%'>" & RigaTesto)
             stringBuild.Append("</td>")
 
