@@ -334,8 +334,8 @@ Partial Public Class frmCompensi
             cbbAnno_inf.Items.Add(CStr(iAnno))
         Next
         ' The month pickers start on the declaration year.
-        cbbAnno.SelectedItem = CStr(rifUltimoAnno)
-        cbbAnno_inf.SelectedItem = CStr(rifUltimoAnno)
+        cbbAnno.SelectedItem = rifUltimoAnno
+        cbbAnno_inf.SelectedItem = rifUltimoAnno
     End Sub
 
     ''' <summary>
@@ -591,7 +591,7 @@ Partial Public Class frmCompensi
         bNewCompenso = True
         lblRiga.Text = "Nuova riga di retribuzione n. " & objCompensi.Rows.Count + 1
         cbbMesePagamento.SelectedItem = CStr(CInt(rifUltimoMese))
-        cbbAnnoPagamento.SelectedItem = CStr(rifUltimoAnno)
+        cbbAnnoPagamento.SelectedItem = rifUltimoAnno
         txtCompenso.Text = Format(0, "0.00")
         txtImponibile.Text = Format(0, "0.00")
         lstPeriodiLavorati.Items.Clear()
