@@ -383,13 +383,13 @@ Public Class frmAnagraficaDipendente
             ' records. Saving an inactive record skips both.
             If chkAttivo.Checked Then
                 If Not Controlli() Then Exit Sub
-                Dim pCf As String = ""
-                pCf = SoloAnagraficaCF(Trim(txtCognome.Text), Trim(txtNome.Text), CDate(meDataNascita.Text), txtSesso.Text)
+                Dim sCfCalcolato As String = ""
+                sCfCalcolato = SoloAnagraficaCF(Trim(txtCognome.Text), Trim(txtNome.Text), CDate(meDataNascita.Text), txtSesso.Text)
                 ' The first 11 characters of an Italian fiscal code are derived from surname,
                 ' name, birth date and sex: 6 letters, then 5 characters for year, month and day.
                 ' Only that part is compared with SoloAnagraficaCF. The user may still keep a code
                 ' that differs.
-                If Microsoft.VisualBasic.Left(txtCodiceFiscale.Text, 11) <> pCf Then
+                If Microsoft.VisualBasic.Left(txtCodiceFiscale.Text, 11) <> sCfCalcolato Then
                     If MessageBox.Show("Il Codice fiscale immesso risulta diverso da quello calcolato." & vbLf & "Se ne conferma, comunque, la correttezza ?", "NORLEBEX", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then
                         txtCodiceFiscale.Focus()
                         Exit Sub
