@@ -467,7 +467,7 @@ Public Class frmDatiAzienda
                 sSQL(0) = sSQL(0) & "'" & Generic.Apice(txtPosINPGI.Text) & "'"
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtRagSoc1.Text) & "'"
                 ' The month is stored as two-digit text, e.g. "3" becomes "03".
-                sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtMese.Text.PadLeft(2, CChar("0"))) & "'"
+                sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtMese.Text.PadLeft(2, "0"c)) & "'"
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(txtAnno.Text) & "'"
                 sSQL(0) = sSQL(0) & " ,'" & Generic.Apice(Main.rifTipoRAI) & "'"
                 sSQL(0) = sSQL(0) & ")"
@@ -498,7 +498,7 @@ Public Class frmDatiAzienda
             Me.MdiParent.Text = "DASM - " & Trim(txtRagSoc1.Text) & "  [" & txtPosINPGI.Text & "]"
 
             Me.MdiParent.Tag = Me.MdiParent.Text
-            Me.MdiParent.Text = Me.MdiParent.Tag & "     periodo: " & Main.rifUltimoMese.PadLeft(2, CChar("0")) & "/" & Main.rifUltimoAnno
+            Me.MdiParent.Text = Me.MdiParent.Tag & "     periodo: " & Main.rifUltimoMese.PadLeft(2, "0"c) & "/" & Main.rifUltimoAnno
 
             MessageBox.Show("Operazione effettuata correttamente", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Information)
 

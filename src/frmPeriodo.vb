@@ -56,7 +56,7 @@ Public Class frmPeriodo
             Main.rifUltimoAnno = CStr(.Item("Anno_rif"))
         End With
 
-        MdiParent.Text = MdiParent.Tag & "     periodo: " & Main.rifUltimoMese.PadLeft(2, CChar("0")) & "/" & Main.rifUltimoAnno
+        MdiParent.Text = MdiParent.Tag & "     periodo: " & Main.rifUltimoMese.PadLeft(2, "0"c) & "/" & Main.rifUltimoAnno
 
         frmMain.Show()
         Me.Close()
