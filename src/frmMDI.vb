@@ -351,19 +351,19 @@ Public Class frmMDI
 
             iPeriodo = 0
 
-            Dim sValue As String
-            sValue = ""
+            Dim strSql As String
+            strSql = ""
 
             dt = New DataTable
 
             ' InvariantCulture keeps the year free of culture-specific separators inside the SQL
             ' text, so 2015 is written as "2015".
-            sValue = "SELECT Id_periodo from STORICO_AZ where Anno_rif <= " & CDbl(sAnno).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            strSql = "SELECT Id_periodo from STORICO_AZ where Anno_rif <= " & CDbl(sAnno).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
             ' Newest periods come first, so the deletion works backwards from the chosen year.
-            sValue += " order by anno_rif desc, mese_rif desc"
+            strSql += " order by anno_rif desc, mese_rif desc"
 
-            Query_Select(sValue, rifAzienda, dt)
+            Query_Select(strSql, rifAzienda, dt)
 
             If dt.Rows.Count = 0 Then
                 MessageBox.Show("Non risultano denunce per l'anno indicato", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
