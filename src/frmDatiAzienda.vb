@@ -170,18 +170,18 @@ Public Class frmDatiAzienda
     Private Function getContratto(ByVal pCodContribuzione As Integer, ByVal sCodAzienda As String) As Integer
         Try
 
-            Dim CercaCF As New DataTable
+            Dim CercaContratto As New DataTable
 
             sSQL = "SELECT Cod_contratto "
             sSQL = sSQL & "FROM TAB_CONTRIBUZIONE "
             sSQL = sSQL & "where Cod_contribuzione = " & pCodContribuzione
             If sCodAzienda <> "" Then
-                Call ManageDB.Query_Select(sSQL, sCodAzienda, CercaCF)
+                Call ManageDB.Query_Select(sSQL, sCodAzienda, CercaContratto)
             Else
-                Call ManageDB.Query_Select_Template(sSQL, CercaCF)
+                Call ManageDB.Query_Select_Template(sSQL, CercaContratto)
             End If
 
-            With CercaCF.Rows(0)
+            With CercaContratto.Rows(0)
                 Return .Item("Cod_contratto")
             End With
 
