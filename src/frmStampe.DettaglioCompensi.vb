@@ -3,10 +3,6 @@ Imports System.Text
 Partial Public Class frmStampe
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 #Region "Funzioni INPGI"
     ''' <summary>
     ''' Builds the whole compensation report as one HTML string and shows it only at the end, so any

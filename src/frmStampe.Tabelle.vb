@@ -3,10 +3,6 @@ Imports System.Text
 Partial Public Class frmStampe
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
     ''' <summary>
     ''' Builds the printable preview of the event table, one row per event ordered by description.
     ''' Each flag column shows a code (Ob, Cs, Fc or F1) when its flag is 1 and a blank cell
