@@ -59,16 +59,16 @@ Partial Public Class frmTotaliStampe
             If iGenerati > 0 Then
                 ' rifFileExport is a path prefix, not a folder. "C:\Out\Ditta" becomes
                 ' "C:\Out\DittaINPGI.DMI".
-                sr = New StreamWriter(rifFileExport & "INPGI.DMI")
+                sw = New StreamWriter(rifFileExport & "INPGI.DMI")
 
                 If EsportaGS() = 0 Then bOkEsporta = False
                 ' On failure the writer is closed, but the partial INPGI.DMI stays on disk.
                 If bOkEsporta = False Then
-                    sr.Close()
+                    sw.Close()
                     Attesa("")
                     Exit Sub
                 Else
-                    sr.Close()
+                    sw.Close()
                 End If
             End If
 
@@ -77,7 +77,7 @@ Partial Public Class frmTotaliStampe
             sNomeFile = rifFileExport.Substring(rifFileExport.LastIndexOf("\") + 1)
 
             If bOkEsporta = False Then
-                sr.Close()
+                sw.Close()
                 Attesa("")
                 Exit Sub
             End If
@@ -366,10 +366,10 @@ Partial Public Class frmTotaliStampe
             sCodTipoRecord = sCodTipoRecord & zPad(iGiornoAnno, 3)
             sCodTipoRecord = sCodTipoRecord & ".T"
             sCodTipoRecord = sCodTipoRecord & Strings.Right(Format(Now(), "yyyyMMddHHmmss"), 6)
-            ' This reuses the form's sr field. The INPGI.DMI writer was already closed before this
+            ' This reuses the form's sw field. The INPGI.DMI writer was already closed before this
             ' call.
             Dim sFileTrasmissione As String = GetPercorsoExport() & "\" & sCodTipoRecord
-            sr = New StreamWriter(sFileTrasmissione)
+            sw = New StreamWriter(sFileTrasmissione)
 
             '------------------INTESTAZIONE ALLEGATO TRASMISSIONE
             sCodTipoRecord = "A              IPGI1  " & sCodFiscDatore & "     16"
@@ -387,7 +387,7 @@ Partial Public Class frmTotaliStampe
             sCodTipoRecord = sCodTipoRecord & Space(31)
             sCodTipoRecord = sCodTipoRecord & "A"
 
-            sr.WriteLine(sCodTipoRecord)
+            sw.WriteLine(sCodTipoRecord)
 
             Application.DoEvents()
 
@@ -432,9 +432,9 @@ Partial Public Class frmTotaliStampe
 
                     If sMsg = "" Then
                         If i < iTotRecord Then
-                            sr.WriteLine(sLine)
+                            sw.WriteLine(sLine)
                         Else
-                            sr.WriteLine(sLine)
+                            sw.WriteLine(sLine)
                         End If
                     End If
 
@@ -444,7 +444,7 @@ Partial Public Class frmTotaliStampe
                     Throw ex
                 End Try
             End While
-            sr.Close()
+            sw.Close()
             ' A line that failed a check leaves no partial transmission file, and the export is not
             ' reported as done.
             If sMsg <> "" Then
@@ -461,7 +461,7 @@ Partial Public Class frmTotaliStampe
 
         Catch ex As Exception
             FileClose(FF)
-            sr.Close()
+            sw.Close()
             MessageBox.Show("Si è verificato un errore interno. Contattare il supporto Syneza.", "NORLEBEX", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Throw ex
         End Try

@@ -60,7 +60,7 @@ Partial Public Class frmTotaliStampe
 
             ' The name is appended to rifFileExport with no separator, so that path must already
             ' end with one. An existing file of the same name is overwritten.
-            sr = New StreamWriter(rifFileExport & "CASAGIT.DMI")
+            sw = New StreamWriter(rifFileExport & "CASAGIT.DMI")
             oldCodFiscale = ""
             lRiga_retribuzione = 0
 
@@ -215,7 +215,7 @@ Partial Public Class frmTotaliStampe
                 bOkEsporta = False
                 Exit Try
             End If
-            sr.WriteLine(sTmp)
+            sw.WriteLine(sTmp)
 
 
             'INPGI
@@ -298,7 +298,7 @@ Partial Public Class frmTotaliStampe
                         bOkEsporta = False
                         Exit Try
                     End If
-                    sr.WriteLine(sTmp)
+                    sw.WriteLine(sTmp)
 
                     sTmp = " "
                     sTmp &= "21" 'Costante
@@ -316,7 +316,7 @@ Partial Public Class frmTotaliStampe
                         bOkEsporta = False
                         Exit Try
                     End If
-                    sr.WriteLine(sTmp)
+                    sw.WriteLine(sTmp)
 
                 End If
 
@@ -381,7 +381,7 @@ Partial Public Class frmTotaliStampe
 
                     sTmp &= strReplica(" ", 68)
                     sTmp &= "#"
-                    sr.WriteLine(sTmp)
+                    sw.WriteLine(sTmp)
                 End If
 
                 ' Record 40 is written only when an event was joined to this pay row.
@@ -535,7 +535,7 @@ Partial Public Class frmTotaliStampe
                     sTmp &= sMeseCDA
                     sTmp &= strReplica(" ", 64)
                     sTmp &= "#"
-                    sr.WriteLine(sTmp)
+                    sw.WriteLine(sTmp)
 
                 End If
 
@@ -549,9 +549,9 @@ Partial Public Class frmTotaliStampe
         Finally
             Attesa("")
 
-            ' Closing flushes buffered lines to the file. sr is only ever assigned in this method
-            ' after the first check passes.
-            If sr IsNot Nothing Then sr.Close()
+            ' Closing flushes buffered lines to the file. When the first check fails, sw is Nothing
+            ' or the form's earlier writer, already closed.
+            If sw IsNot Nothing Then sw.Close()
         End Try
 
     End Sub

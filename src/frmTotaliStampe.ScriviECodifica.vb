@@ -52,13 +52,13 @@ Partial Public Class frmTotaliStampe
                 If pGiro <> 1 Then
                     ' From the second pass on, every 101 record is preceded by a 100 line. That
                     ' line takes the 16 characters after the three-character record type.
-                    sr.WriteLine("100" & Mid(Cosa, 4, 16) & Space(70) & MyRecord & Generic.strReplica("0", 10))
+                    sw.WriteLine("100" & Mid(Cosa, 4, 16) & Space(70) & MyRecord & Generic.strReplica("0", 10))
                 End If
             End If
 
             Cosa = Cosa & Generic.strReplica("*", 10)
 
-            sr.WriteLine(Cosa)
+            sw.WriteLine(Cosa)
 
         Catch ex As Exception
             Generic.RegistraErrore(rifCodAzienda, Me.Name, "Scrivi", Err.Number, Err.Description)

@@ -362,7 +362,7 @@ Partial Public Class frmTotaliStampe
     End Sub
 
     Dim Conta As Integer
-    Public sr As StreamWriter
+    Public sw As StreamWriter
     Dim bOkEsporta As Boolean
 
     Public Sub VisualizzaPeriodo()
