@@ -117,8 +117,8 @@ Partial Public Class frmStampe
                     rwAllegato.Append("<td style='text-align: right; font-family: Arial; font-size: 12'>" & "&nbsp;" & "</td>")
 
                     ' Every listed row adds to the debit total. An amount read as DBNull makes
-                    ' this addition throw, and the catch below replaces the whole preview with the
-                    ' error message.
+                    ' this addition throw, and the catch below shows the error message, leaving
+                    ' the previous preview.
                     Totale1 = Totale1 + .Item("Contributi")
 
                 End With
