@@ -421,9 +421,6 @@ Partial Public Class frmStampe
                         strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(CDbl("0" & .Item("Retr_figurativa")), "N") & "</td>")
                         TotPersa = TotPersa + .Item("Retr_figurativa")
 
-                        Dim HHHH As Double
-                        HHHH = 0
-
                         strHTML.Append("<td style='text-align: center; font-family: Arial; font-size: 10'>" & Format(CDbl("0" & .Item("Quota_TFR")), "N") & "</td>")
                         TotTFRSuRetribuzionePersa = TotTFRSuRetribuzionePersa + .Item("Quota_TFR")
 
